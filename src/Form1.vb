@@ -146,7 +146,7 @@ Public Class Form1
         JK_Powiedz(False)
         GroupBox3.Enabled = True
     End Sub
-    Public Function oddaj_Kontrahenta(_Indeks_Knt, _Nr_system, _czy_rs) As Integer
+    Public Function oddaj_Kontrahenta(_Indeks_Knt, _Nr_system, Optional _czy_rs = False) As Integer
         Dim i As Integer = 0
         If IsDBNull(_Indeks_Knt) = False Then
             If _Indeks_Knt.ToString.Trim <> "" Then

@@ -1,0 +1,40 @@
+' Zastępstwo biblioteki JK_Biblioteka_1 (biblioteka autora, niedostępna): Form_Status, okno komunikatów
+' importu. "#C" na początku opisu oznacza błąd (czerwony), "#P" ostrzeżenie (pomarańczowy); znacznik
+' nie jest wyświetlany.
+Public Class Form_Status
+    Inherits Form
+    Public ListBox_Opis As New ListBox
+    Public Button_Zamknij As New Button
+
+    Sub New()
+        Text = "Status"
+        Size = New Size(700, 400)
+        ListBox_Opis.Dock = DockStyle.Fill
+        ListBox_Opis.DrawMode = DrawMode.OwnerDrawFixed
+        ListBox_Opis.HorizontalScrollbar = True
+        AddHandler ListBox_Opis.DrawItem, AddressOf Rysuj_Opis
+        Button_Zamknij.Text = "Zamknij"
+        Button_Zamknij.Dock = DockStyle.Bottom
+        Button_Zamknij.Enabled = False
+        AddHandler Button_Zamknij.Click, Sub() Close()
+        Controls.Add(ListBox_Opis)
+        Controls.Add(Button_Zamknij)
+    End Sub
+
+    Public Sub Dodaj_Opis(ByVal opis As String)
+        ListBox_Opis.Items.Add(opis)
+        ListBox_Opis.TopIndex = ListBox_Opis.Items.Count - 1
+        ListBox_Opis.Refresh()
+    End Sub
+
+    Private Sub Rysuj_Opis(sender As Object, e As DrawItemEventArgs)
+        If e.Index < 0 Then Return
+        Dim opis As String = ListBox_Opis.Items(e.Index).ToString
+        Dim kolor As Color = e.ForeColor
+        If opis.StartsWith("#C") Then kolor = Color.Red
+        If opis.StartsWith("#P") Then kolor = Color.DarkOrange
+        If opis.StartsWith("#C") Or opis.StartsWith("#P") Then opis = opis.Substring(2)
+        e.DrawBackground()
+        TextRenderer.DrawText(e.Graphics, opis, e.Font, e.Bounds, kolor, TextFormatFlags.Left)
+    End Sub
+End Class
