@@ -36,11 +36,14 @@ Public MustInherit Class Test_Formy
         Return Application.OpenForms.OfType(Of Form_Status).SelectMany(Function(f) f.ListBox_Opis.Items.Cast(Of String)).ToList
     End Function
 
+    ' Baza formy (Form1 otwiera ją w konstruktorze), czytana przez Tabela_Select.
     Protected Function Baza(ByVal pola As String, ByVal tabela As String, Optional ByVal warunek As String = "", Optional ByVal sortowanie As String = "") As DataTable
+        Assert.NotNull(Forma)
         Return Module_JK_Tabele.Tabela_Select(pola, tabela, warunek, sortowanie, False)
     End Function
 
     Protected Sub Wykonaj(ByVal sql As String)
+        Assert.NotNull(Forma)
         Assert.Equal("", Module_JK_Tabele.Tabela_WykonajPolecenie_Message_Ex(sql, False))
     End Sub
 
