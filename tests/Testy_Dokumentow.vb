@@ -177,4 +177,59 @@ Public Class Testy_Dokumentow
         Assert.Contains(Opisy(), Function(o) o.StartsWith("#CBłąd odczytu pliku PW.TXT - przerywam import PW z pliku!"))
         Assert.Equal(0L, Baza("count(*)", "DOKUMENT_MAGAZYNOWY").Rows(0)(0))
     End Sub
+    Private Sub Zapisz_FS(ByVal co As String, ByVal naglowki As IEnumerable(Of Object()), ByVal pozycje As IEnumerable(Of Object()), ByVal stawki As IEnumerable(Of Object()))
+        Zapisz_DBF("_" & co & ".DBF", {"NR_SYSTEM:N:6", "NR_REK:N:6", "INDEKS_KON:C:10", "DATA:D:8", "TERMIN:N:3", "PLAT_BIEZ:C:5", "SPOS_ZAP:C:5", "NR_FK:C:15", "PLATNIK:C:20", "ADRES1:C:20", "ADRES2:C:20", "UWAGI:C:20", "UWAGI1:C:20", "WALUTA:C:3", "KURS:N:8:4", "OPERATOR:C:5"}, naglowki)
+        Zapisz_DBF("_" & co & "_LIST.DBF", {"NR_SYSTEM:N:6", "NR_REK:N:6", "INDEKS:C:20", "CENA_SPRZ:N:10:2", "ILOSC:N:10:3", "VAT:C:2", "NAZWA_J_M:C:5"}, pozycje)
+        Zapisz_DBF("_" & co & "_VAT.DBF", {"NR_SYSTEM:N:6", "NR_REK:N:6", "VAT:C:2"}, stawki)
+    End Sub
+
+    <Fact>
+    Public Sub FV_faktury_z_pozycjami_i_wyroznikiem_NR_FK()
+        Artykuly()
+        Kontrahent(3, "K1")
+        Zapisz_FS("FK", {New Object() {2, 2, "K1", Dzien, 0, "X", "", "FK/2", "", "", "", "", "", "EUR", 4.3, "GD"}, New Object() {1, 1, "K1", Dzien, 14, "", "", "FK/1", "", "", "", "", "", "", Nothing, "TB"}},
+                  {New Object() {1, 1, "ZAW-1", 10.5, 2, "23", "szt."}, New Object() {1, 2, "POMPA", 100, 1, "", "szt."}, New Object() {2, 3, "ZAW-1", 10, 3, "23", "szt."}},
+                  {New Object() {1, 1, "8"}})
+        Migruj(Forma.CheckBox_DokHandlowe, Forma.CheckBox_FV)
+        Dim d As DataTable = Baza("*", "DOKUMENT_HANDLOWY", "", "ID_DOKUMENTU_HANDLOWEGO")
+        Assert.Equal(2, d.Rows.Count)
+        Assert.Equal({"FV/1", 1L, 1L, "FK/1", 3L, "przelew", CLng(Dzien_Bazy), CLng(Dzien_Bazy + 14), 121.0, 133.83, 0.0, "", 4L},
+                     {d.Rows(0)("NUMER"), d.Rows(0)("ID_TYPU"), d.Rows(0)("ZATWIERDZONY"), d.Rows(0)("WYROZNIK"), d.Rows(0)("ID_KONTRAHENTA"), d.Rows(0)("FORMA_PLATNOSCI"), d.Rows(0)("DATA"), d.Rows(0)("TERMIN_PLATNOSCI"), d.Rows(0)("WARTOSC_NETTO"), d.Rows(0)("WARTOSC_BRUTTO"), d.Rows(0)("WARTOSC_NETTO_WAL"), d.Rows(0)("SYM_WAL"), d.Rows(0)("ID_HANDLOWCA")})
+        Assert.Equal({"FV/2", "FK/2", "gotówka", 30.0, 36.9, "EUR", 4.3, 30.0}, {d.Rows(1)("NUMER"), d.Rows(1)("WYROZNIK"), d.Rows(1)("FORMA_PLATNOSCI"), d.Rows(1)("WARTOSC_NETTO"), d.Rows(1)("WARTOSC_BRUTTO"), d.Rows(1)("SYM_WAL"), d.Rows(1)("KURS_WALUTY"), d.Rows(1)("WARTOSC_NETTO_WAL")})
+        Dim p As DataTable = Baza("ID_ARTYKULU, ILOSC, CENA_NETTO, CENA_BRUTTO, KOD_VAT", "POZYCJA_DOKUMENTU_MAGAZYNOWEGO", "ID_DOK_HANDLOWEGO = " & d.Rows(0)("ID_DOKUMENTU_HANDLOWEGO"), "ID_POZ_DOK_MAG")
+        Assert.Equal({1L, 2.0, 10.5, 12.92, "23"}, p.Rows(0).ItemArray)
+        Assert.Equal({2L, 1.0, 100.0, 108.0, "8"}, p.Rows(1).ItemArray)
+        Assert.Equal("Zakończono import dokumentów FK (2)", Forma.TSL_Status.Text)
+        Assert.DoesNotContain(Opisy(), Function(o) o.StartsWith("#"))
+    End Sub
+
+    <Fact>
+    Public Sub PA_paragon_bez_kontrahenta_na_kontrahencie_detalicznym()
+        Artykuly()
+        Kontrahent(3, "K1")
+        Kontrahent(9, "1")
+        Zapisz_FS("RS", {New Object() {1, 1, "", Dzien, 0, "X", "", "R/1", "Jan Nowak", "Rynek 1", "", "", "", "", Nothing, "GD"}, New Object() {2, 2, "K1", Dzien, 0, "X", "", "R/2", "", "", "", "", "", "", Nothing, "GD"}},
+                  {New Object() {1, 1, "ZAW-1", 12.3, 2, "23", "szt."}, New Object() {2, 2, "POMPA", 108, 1, "8", "szt."}},
+                  New List(Of Object()))
+        Migruj(Forma.CheckBox_DokHandlowe, Forma.CheckBox_PA)
+        Dim d As DataTable = Baza("NUMER, ID_TYPU, ZATWIERDZONY, ID_KONTRAHENTA, WARTOSC_NETTO, WARTOSC_BRUTTO, UWAGI", "DOKUMENT_HANDLOWY", "", "ID_DOKUMENTU_HANDLOWEGO")
+        Assert.Equal({"PA/1", 2L, 1L, 9L, 24.6, 24.6, "Jan Nowak" & vbCrLf & "Rynek 1" & vbCrLf & vbCrLf & vbCrLf}, d.Rows(0).ItemArray)
+        Assert.Equal({"PA/2", 2L, 1L, 3L, 108.0, 108.0, ""}, d.Rows(1).ItemArray)
+        Assert.Contains("#PINDEKS_KON jest pustym ciągiem!  podstawiam kontrahenta (pole10 = '1') o ID = 9 z tabeli KONTRAHENT, NR_SYSTEM=1", Opisy())
+        Assert.Equal("Zakończono import dokumentów RS (2)", Forma.TSL_Status.Text)
+    End Sub
+
+    <Fact>
+    Public Sub FVK_koryguje_fakture_z_importu_FV()
+        Artykuly()
+        Kontrahent(3, "K1")
+        Zapisz_FS("FK", {New Object() {1, 1, "K1", Dzien, 14, "", "", "FK/1", "", "", "", "", "", "", Nothing, "GD"}}, {New Object() {1, 1, "ZAW-1", 10, 5, "23", "szt."}, New Object() {1, 2, "POMPA", 100, 1, "8", "szt."}}, New List(Of Object()))
+        Zapisz_FVK({New Object() {1, 1, "K1", Dzien, 14, "", "", "FK/1", "", "KF/1", "", "", "", "", Nothing, "GD"}}, {New Object() {1, "ZAW-1", 9, "23", 5, 4, 10, "szt."}})
+        Migruj(Forma.CheckBox_DokHandlowe, Forma.CheckBox_FV, Forma.CheckBox_FVK)
+        Dim k As DataTable = Baza("ID_DOKUMENTU_HANDLOWEGO, NUMER, ID_DOK_KORYGOWANEGO, WARTOSC_NETTO, WARTOSC_BRUTTO", "DOKUMENT_HANDLOWY", "ID_TYPU = 3")
+        Assert.Equal({"FVk/1", 1L, -14.0, -17.22}, k.Rows(0).ItemArray.Skip(1))
+        Dim p As DataTable = Baza("ID_ARTYKULU, ILOSC, CENA_NETTO", "POZYCJA_DOKUMENTU_MAGAZYNOWEGO", "ID_DOK_HANDLOWEGO = " & k.Rows(0)(0), "ID_ARTYKULU")
+        Assert.Equal({1L, 4.0, 9.0}, p.Rows(0).ItemArray)
+        Assert.Equal({2L, 1.0, 100.0}, p.Rows(1).ItemArray)
+    End Sub
 End Class

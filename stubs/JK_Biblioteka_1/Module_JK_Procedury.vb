@@ -35,6 +35,8 @@ Friend Module Module_JK_Procedury
             Case "RM_ZATWIERDZZAMOWIENIE_SERVER"
                 Wykonaj("update ZAMOWIENIE set ID_KONTRAHENTA = @p1, ID_TYPU = @p2, NUMER = @p3, DATA = @p4, DATA_REALIZACJI = @p5, NR_ZAMOWIENIA_KLIENTA = @p6, ID_HANDLOWCA = @p7, KURS_WALUTY = @p8, DATA_KURSU = @p9, SYM_WAL = @p10, UWAGI = @p11, OPIS = @p12, ZATWIERDZONE = 1 where ID_ZAMOWIENIA = @p0", _
                         a(0), a(1), a(2), Numer(a(3), a(4), "ZAMOWIENIE", "ID_TYPU", a(2)), a(11), a(12), a(16), a(18), a(19), a(20), a(21), a(27), a(28))
+            Case "JL_DODAJDOKUMENTHANDLOWY_SERVER"
+                a(7) = Wstaw("insert into DOKUMENT_HANDLOWY (ID_FIRMY, ID_MAGAZYNU, ID_TYPU, DATA, ID_KONTRAHENTA, ID_PLATNIKA, ID_UZYTKOWNIKA, WYROZNIK) values (@p0, @p1, @p2, @p3, @p4, @p4, @p5, @p6)", a(0), a(1), a(2), a(3), a(4), a(5), a(6))
             Case "JL_DODAJDOKUMENTKOREKTY"
                 ' korekta dokumentu a(0) (oryginał a(1)) z kopiami jego pozycji
                 Dim id As Long = Wstaw("insert into DOKUMENT_HANDLOWY (ID_DOK_KORYGOWANEGO, ID_DOK_ORYGINALNEGO, DATA, ID_KONTRAHENTA, ID_PLATNIKA, ID_FIRMY, ID_MAGAZYNU, ID_TYPU, ID_UZYTKOWNIKA) values (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8)", a(0), a(1), a(2), a(3), a(4), a(5), a(6), a(7), a(8))
