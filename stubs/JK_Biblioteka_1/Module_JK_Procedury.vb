@@ -44,9 +44,9 @@ Friend Module Module_JK_Procedury
                         "select ID_DOK_MAGAZYNOWEGO, @p1, ID_ARTYKULU, JEDNOSTKA, PRZELICZNIK, ILOSC, KOD_VAT, CENA_NETTO, CENA_BRUTTO, CENA_NETTO_WAL, CENA_BRUTTO_WAL, ifnull(ID_POZ_ORYGINALNEJ, ID_POZ_DOK_MAG), ID_POZ_DOK_MAG from POZYCJA_DOKUMENTU_MAGAZYNOWEGO where ID_DOK_HANDLOWEGO = @p0", a(0), id)
             Case "JL_SUMUJDOKUMENTKOREKTY_SERVER"
                 ' sumy korekty: wartość pozycji po korekcie minus wartość pozycji korygowanych
-                Dim sumy As DataTable = Tabela("select ifnull(sum(round(p.ILOSC * p.CENA_NETTO, 2) - round(k.ILOSC * k.CENA_NETTO, 2)), 0), ifnull(sum(round(p.ILOSC * p.CENA_BRUTTO, 2) - round(k.ILOSC * k.CENA_BRUTTO, 2)), 0), " & _
+                Dim sumy As DataTable = Tabela_Z_Bazy("select ifnull(sum(round(p.ILOSC * p.CENA_NETTO, 2) - round(k.ILOSC * k.CENA_NETTO, 2)), 0), ifnull(sum(round(p.ILOSC * p.CENA_BRUTTO, 2) - round(k.ILOSC * k.CENA_BRUTTO, 2)), 0), " & _
                     "ifnull(sum(round(p.ILOSC * p.CENA_NETTO_WAL, 2) - round(k.ILOSC * k.CENA_NETTO_WAL, 2)), 0), ifnull(sum(round(p.ILOSC * p.CENA_BRUTTO_WAL, 2) - round(k.ILOSC * k.CENA_BRUTTO_WAL, 2)), 0) " & _
-                    "from POZYCJA_DOKUMENTU_MAGAZYNOWEGO p inner join POZYCJA_DOKUMENTU_MAGAZYNOWEGO k on k.ID_POZ_DOK_MAG = p.ID_POZ_KORYGOWANEJ where p.ID_DOK_HANDLOWEGO = @p0", a(0))
+                    "from POZYCJA_DOKUMENTU_MAGAZYNOWEGO p inner join POZYCJA_DOKUMENTU_MAGAZYNOWEGO k on k.ID_POZ_DOK_MAG = p.ID_POZ_KORYGOWANEJ where p.ID_DOK_HANDLOWEGO = @p0", New Dictionary(Of String, Object) From {{"@p0", a(0)}})
                 For i As Integer = 0 To 3
                     a(4 + i) = sumy.Rows(0)(i)
                 Next
@@ -96,13 +96,5 @@ Friend Module Module_JK_Procedury
         Using k As SqliteCommand = Polecenie(sql, wartosci)
             Return k.ExecuteScalar()
         End Using
-    End Function
-
-    Private Function Tabela(ByVal sql As String, ByVal ParamArray wartosci() As Object) As DataTable
-        Dim t As New DataTable
-        Using k As SqliteCommand = Polecenie(sql, wartosci), r As SqliteDataReader = k.ExecuteReader()
-            t.Load(r)
-        End Using
-        Return t
     End Function
 End Module
