@@ -1,8 +1,9 @@
 ' Zastępstwo biblioteki JK_Biblioteka_1 i sterownika dBASE (niedostępnych): odczyt tabel dBASE III/IV.
+' Tabela przefiltrowana (np. " NR_SYSTEM = 12") i posortowana jak w DataView.
 ' Pola C, N, F, D i L (M jako puste); tekst w stronie kodowej z bajtu sterownika języka nagłówka
 ' (0x64 -> 852, 0xC8 -> 1250, inaczej 1250); puste liczby i daty jako DBNull; usunięte rekordy pominięte.
 Friend Module Module_JK_DBF
-    Friend Function Czytaj_DBF(ByVal katalog As String, ByVal plik As String) As DataTable
+    Friend Function Czytaj_DBF(ByVal katalog As String, ByVal plik As String, ByVal warunek As String, ByVal sortowanie As String) As DataTable
         Dim dane() As Byte = IO.File.ReadAllBytes(IO.Path.Combine(katalog, plik))
         Dim liczba_rekordow As Integer = BitConverter.ToInt32(dane, 4)
         Dim dl_naglowka As Integer = BitConverter.ToUInt16(dane, 8)
@@ -50,6 +51,6 @@ Friend Module Module_JK_DBF
             Next
             tabela.Rows.Add(wiersz)
         Next
-        Return tabela
+        Return New DataView(tabela, warunek, sortowanie, DataViewRowState.CurrentRows).ToTable
     End Function
 End Module

@@ -138,7 +138,7 @@ Friend Module Module_JK_TSQL
 
     ' SELECT * INTO tabela FROM OPENROWSET(... DBQ=katalog ..., 'SELECT * FROM plik [order by ...]')
     Private Sub Tabela_Z_DBF(ByVal tabela As String, ByVal katalog As String, ByVal plik As String, ByVal sortowanie As String)
-        Dim dane As DataTable = New DataView(Czytaj_DBF(katalog, plik), "", sortowanie, DataViewRowState.CurrentRows).ToTable
+        Dim dane As DataTable = Czytaj_DBF(katalog, plik, "", sortowanie)
         Dim kolumny As New List(Of String), parametry As New List(Of String)
         For Each k As DataColumn In dane.Columns
             Dim typ As String = "TEXT"

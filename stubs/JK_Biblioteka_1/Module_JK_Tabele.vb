@@ -89,8 +89,7 @@ Public Module Module_JK_Tabele
     ' Plik DBF jako tabela, przefiltrowana (np. " NR_SYSTEM = 12") i posortowana.
     Public Function Tabela_Select_DBFIV(ByVal pola As String, ByVal plik As String, ByVal warunek As String, ByVal sortowanie As String, ByVal katalog As String) As DataTable
         Try
-            Dim widok As New DataView(Czytaj_DBF(katalog, plik), warunek, sortowanie, DataViewRowState.CurrentRows)
-            Return widok.ToTable
+            Return Czytaj_DBF(katalog, plik, warunek, sortowanie)
         Catch ex As Exception
             Pokaz_Blad(ex.Message)
             Return New DataTable
