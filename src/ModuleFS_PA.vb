@@ -11,7 +11,7 @@ Module ModuleFS_PA
 
     Sub Importuj_FS_PASQL(ByVal _CO As String, ByVal _Form As Form1)
         Dim sql As String = ""
-        Dim Parametry As Mono.Data.Sqlite.SqliteParameterCollection = Tabela_WykonajPolecenie_Baza_Command.Parameters
+        Dim Parametry = Tabela_WykonajPolecenie_Baza_Command.Parameters
 
         Tabela_WykonajPolecenie_Baza_Command.CommandTimeout = 0
 
@@ -54,6 +54,7 @@ Module ModuleFS_PA
             Dim IdOkrTotalu As Integer = 1
             Dim Tabela_Pol_Okr As DataTable = Tabela_Select("convert(int, WARTOSC)", "dbo.INTERUZYTKOWNIKPOZYCJA WITH (NOLOCK)", "id_firmy = " & _Form.pom_idfirmy & " and ID_Uzytkownika = " & _Form.pom_IdUzytkownika & " and id_pozycji = 200", "", False)
             If Tabela_Pol_Okr.Rows.Count > 0 Then IdOkrTotalu = Tabela_Pol_Okr.Rows(0).Item(0)
+            Dim TypCeny As String = IIf(_CO = "RS", "Brutto", "Netto")
 
             For Each Pozycja_FS As DataRow In tab_FS.Rows
                 Dim pom_tab_VAT As New ArrayList
@@ -94,7 +95,7 @@ Module ModuleFS_PA
                     Dim Forma_Platnosci_pom2 As String = IIf(JK_Null(Pozycja_FS.Item("PLAT_BIEZ"), "").ToString.Trim <> "" And JK_Null(Pozycja_FS.Item("SPOS_ZAP"), "").ToString.Trim = "", "gotówka", "przelew")
 
                     Parametry.Clear()
-                    Parametry.AddWithValue("@WYROZNIK", JK_Null(Pozycja_FS.Item("NR_FK"), "").ToString.Trim)
+                    Parametry.AddWithValue("@WYROZNIK", JK_Null(Pozycja_FS.Item("NR_FK"), "").ToString.Replace(",", ".").Trim)
                     sql = "Declare @id_dok_handlowego numeric" & vbCrLf
                     sql = sql + "exec JL_DodajDokumentHandlowy_Server " & _Form.pom_idfirmy & ", " & _Form.pom_IdMagazynu & ", " & TypDokumentu_pom & ", " & DataPrzeksiegowania_pom & ", " & ID_Kontrahenta & ", " & _Form.pom_IdUzytkownika & ", @WYROZNIK, @id_dok_handlowego OUTPUT" & vbCrLf
                     sql = sql + "select  @id_dok_handlowego as id_dok_handlowego" & vbCrLf
@@ -146,7 +147,10 @@ Module ModuleFS_PA
 
                                     Dim do_dodania_vat As Integer = IIf(temp_VAT = "ZW" Or temp_VAT = "WN" Or temp_VAT = "", 0, temp_VAT)
 
-                                    suma_netto = suma_netto + (Pozycja_FS_L.Item("CENA_SPRZ") * Pozycja_FS_L.Item("ilosc"))
+                                    ' paragon (RS): CENA_SPRZ jest ceną brutto
+                                    Dim Cena_Netto_pom As Double = IIf(_CO = "RS", Math.Round(Pozycja_FS_L.Item("CENA_SPRZ") / (1 + do_dodania_vat / 100), 2), Pozycja_FS_L.Item("CENA_SPRZ"))
+                                    Dim Cena_Brutto_pom As Double = IIf(_CO = "RS", Pozycja_FS_L.Item("CENA_SPRZ"), Math.Round(Pozycja_FS_L.Item("CENA_SPRZ") * (1 + do_dodania_vat / 100), 2))
+                                    suma_netto = suma_netto + (Cena_Netto_pom * Pozycja_FS_L.Item("ilosc"))
                                     Module1.dodaj_pozycje_do_pom_tab_VAT(pom_tab_VAT, Pozycja_FS_L.Item("CENA_SPRZ") * Pozycja_FS_L.Item("ilosc"), do_dodania_vat)
 
                                     Parametry.Clear()
@@ -154,8 +158,8 @@ Module ModuleFS_PA
                                     Parametry.AddWithValue("@JEDNOSTKA", Replace(JK_Null(Pozycja_FS_L.Item("NAZWA_J_M"), ""), ",", "."))
                                     Parametry.AddWithValue("@ILOSC", Pozycja_FS_L.Item("ilosc"))
                                     Parametry.AddWithValue("@KOD_VAT", CStr(do_dodania_vat))
-                                    Parametry.AddWithValue("@CENA_NETTO", Pozycja_FS_L.Item("CENA_SPRZ"))
-                                    Parametry.AddWithValue("@CENA_BRUTTO", Math.Round(Pozycja_FS_L.Item("CENA_SPRZ") * (1 + do_dodania_vat / 100), 2))
+                                    Parametry.AddWithValue("@CENA_NETTO", Cena_Netto_pom)
+                                    Parametry.AddWithValue("@CENA_BRUTTO", Cena_Brutto_pom)
                                     sql = "insert into POZYCJA_DOKUMENTU_MAGAZYNOWEGO (ID_DOK_HANDLOWEGO, ID_ARTYKULU, JEDNOSTKA, PRZELICZNIK, ILOSC, KOD_VAT, CENA_NETTO, CENA_BRUTTO, CENA_NETTO_WAL, CENA_BRUTTO_WAL) values (" & id_dok_handlowego & ", @ID_ARTYKULU, @JEDNOSTKA, 1, @ILOSC, @KOD_VAT, @CENA_NETTO, @CENA_BRUTTO, @CENA_NETTO, @CENA_BRUTTO)"
                                     _Form.Tab_Wyk_Pol_Mes(sql, Pozycja_FS_L.Item("NR_SYSTEM"), JK_Null(Pozycja_FS_L.Item("Nr_rek"), "NULL"))
 
@@ -181,7 +185,7 @@ Module ModuleFS_PA
                             Parametry.AddWithValue("@KURS", IIf(JK_Null(Pozycja_FS.Item("WALUTA"), "").ToString.Trim = "", 1, JK_Null(Pozycja_FS.Item("kurs"), 1)))
                             sql = "declare @num_format varchar(50), @num_okresnumeracji tinyint, @num_auto TinyInt, @num_niezalezna TinyInt" & vbCrLf
                             sql = sql + "EXEC dbo.JL_PobierzFormatNumeracji_Server " & _Form.pom_idfirmy & ",4," & TypDokumentu_pom & "," & _Form.pom_IdMagazynu & ",@num_format OUTPUT,@num_okresnumeracji OUTPUT,@num_auto OUTPUT,@num_niezalezna OUTPUT" & vbCrLf
-                            sql = sql + "EXEC dbo.JL_ZatwierdzDokumentHandlowy_Server " & id_dok_handlowego & "," & TypDokumentu_pom & ",'',  @num_format,@num_okresnumeracji,@num_auto,@num_niezalezna," & _Form.pom_idfirmy & "," & _Form.pom_IdMagazynu & ",'" & Forma_Platnosci_pom2 & "','" & Replace(Forma_Platnosci_pom, "'", "''") & "'," & DataPrzeksiegowania_pom & "," & DataPrzeksiegowania_pom & "," & DataPrzeksiegowania_pom & "," & ID_Kontrahenta & "," & ID_Kontrahenta & ",'', @UWAGI,0,2," & DataTerminuPlatnosci_pom & ",0,0,0," & Replace(suma_netto, ",", ".") & ",2," & Module1.podsumuj_pozycje_do_pom_tab_VAT(pom_tab_VAT, _CO) & "," & IIf(JK_Null(Pozycja_FS.Item("WALUTA"), "").ToString.Trim = "", 0, 1) & ",@WALUTA,@KURS," & DataPrzeksiegowania_pom & ",0,0, 's', 'Netto', 'FIFO',0,0,0," & IdOkrTotalu & "," & Oddaj_Handlowca(JK_Null(Pozycja_FS.Item("OPERATOR"), "")) & ",0,0,0,1,0,0,0" & vbCrLf
+                            sql = sql + "EXEC dbo.JL_ZatwierdzDokumentHandlowy_Server " & id_dok_handlowego & "," & TypDokumentu_pom & ",'',  @num_format,@num_okresnumeracji,@num_auto,@num_niezalezna," & _Form.pom_idfirmy & "," & _Form.pom_IdMagazynu & ",'" & Forma_Platnosci_pom2 & "','" & Replace(Forma_Platnosci_pom, "'", "''") & "'," & DataPrzeksiegowania_pom & "," & DataPrzeksiegowania_pom & "," & DataPrzeksiegowania_pom & "," & ID_Kontrahenta & "," & ID_Kontrahenta & ",'', @UWAGI,0,2," & DataTerminuPlatnosci_pom & ",0,0,0," & Replace(suma_netto, ",", ".") & ",2," & Module1.podsumuj_pozycje_do_pom_tab_VAT(pom_tab_VAT, _CO) & "," & IIf(JK_Null(Pozycja_FS.Item("WALUTA"), "").ToString.Trim = "", 0, 1) & ",@WALUTA,@KURS," & DataPrzeksiegowania_pom & ",0,0, 's', '" & TypCeny & "', 'FIFO',0,0,0," & IdOkrTotalu & "," & Oddaj_Handlowca(JK_Null(Pozycja_FS.Item("OPERATOR"), "")) & ",0,0,0,1,0,0,0" & vbCrLf
                             Brak_KNT_Uwagi = ""
                             _Form.Tab_Wyk_Pol_Mes(sql, Pozycja_FS.Item("NR_SYSTEM"), "0")
 

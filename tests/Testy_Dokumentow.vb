@@ -213,8 +213,10 @@ Public Class Testy_Dokumentow
                   New List(Of Object()))
         Migruj(Forma.CheckBox_DokHandlowe, Forma.CheckBox_PA)
         Dim d As DataTable = Baza("NUMER, ID_TYPU, ZATWIERDZONY, ID_KONTRAHENTA, WARTOSC_NETTO, WARTOSC_BRUTTO, UWAGI", "DOKUMENT_HANDLOWY", "", "ID_DOKUMENTU_HANDLOWEGO")
-        Assert.Equal({"PA/1", 2L, 1L, 9L, 24.6, 24.6, "Jan Nowak" & vbCrLf & "Rynek 1" & vbCrLf & vbCrLf & vbCrLf}, d.Rows(0).ItemArray)
-        Assert.Equal({"PA/2", 2L, 1L, 3L, 108.0, 108.0, ""}, d.Rows(1).ItemArray)
+        Assert.Equal({"PA/1", 2L, 1L, 9L, 20.0, 24.6, "Jan Nowak" & vbCrLf & "Rynek 1" & vbCrLf & vbCrLf & vbCrLf}, d.Rows(0).ItemArray)
+        Assert.Equal({"PA/2", 2L, 1L, 3L, 100.0, 108.0, ""}, d.Rows(1).ItemArray)
+        ' ceny paragonu są brutto: netto = 12,30 / 1,23
+        Assert.Equal({10.0, 12.3}, Baza("CENA_NETTO, CENA_BRUTTO", "POZYCJA_DOKUMENTU_MAGAZYNOWEGO", "ID_ARTYKULU = 1").Rows(0).ItemArray)
         Assert.Contains("#PINDEKS_KON jest pustym ciągiem!  podstawiam kontrahenta (pole10 = '1') o ID = 9 z tabeli KONTRAHENT, NR_SYSTEM=1", Opisy())
         Assert.Equal("Zakończono import dokumentów RS (2)", Forma.TSL_Status.Text)
     End Sub
@@ -223,8 +225,9 @@ Public Class Testy_Dokumentow
     Public Sub FVK_koryguje_fakture_z_importu_FV()
         Artykuly()
         Kontrahent(3, "K1")
-        Zapisz_FS("FK", {New Object() {1, 1, "K1", Dzien, 14, "", "", "FK/1", "", "", "", "", "", "", Nothing, "GD"}}, {New Object() {1, 1, "ZAW-1", 10, 5, "23", "szt."}, New Object() {1, 2, "POMPA", 100, 1, "8", "szt."}}, New List(Of Object()))
-        Zapisz_FVK({New Object() {1, 1, "K1", Dzien, 14, "", "", "FK/1", "", "KF/1", "", "", "", "", Nothing, "GD"}}, {New Object() {1, "ZAW-1", 9, "23", 5, 4, 10, "szt."}})
+        ' NR_FK z przecinkiem: WYROZNIK "FK.1", jak go szuka import FVK
+        Zapisz_FS("FK", {New Object() {1, 1, "K1", Dzien, 14, "", "", "FK,1", "", "", "", "", "", "", Nothing, "GD"}}, {New Object() {1, 1, "ZAW-1", 10, 5, "23", "szt."}, New Object() {1, 2, "POMPA", 100, 1, "8", "szt."}}, New List(Of Object()))
+        Zapisz_FVK({New Object() {1, 1, "K1", Dzien, 14, "", "", "FK,1", "", "KF/1", "", "", "", "", Nothing, "GD"}}, {New Object() {1, "ZAW-1", 9, "23", 5, 4, 10, "szt."}})
         Migruj(Forma.CheckBox_DokHandlowe, Forma.CheckBox_FV, Forma.CheckBox_FVK)
         Dim k As DataTable = Baza("ID_DOKUMENTU_HANDLOWEGO, NUMER, ID_DOK_KORYGOWANEGO, WARTOSC_NETTO, WARTOSC_BRUTTO", "DOKUMENT_HANDLOWY", "ID_TYPU = 3")
         Assert.Equal({"FVk/1", 1L, -14.0, -17.22}, k.Rows(0).ItemArray.Skip(1))
