@@ -11,6 +11,7 @@ Public Class Form_Status
         Size = New Size(700, 400)
         ListBox_Opis.Dock = DockStyle.Fill
         ListBox_Opis.DrawMode = DrawMode.OwnerDrawFixed
+        ListBox_Opis.ItemHeight = ListBox_Opis.Font.Height + 2 ' z dolnym brzegiem znaku "_"
         ListBox_Opis.HorizontalScrollbar = True
         AddHandler ListBox_Opis.DrawItem, AddressOf Rysuj_Opis
         Button_Zamknij.Text = "Zamknij"
@@ -23,6 +24,8 @@ Public Class Form_Status
 
     Public Sub Dodaj_Opis(ByVal opis As String)
         ListBox_Opis.Items.Add(opis)
+        ' pasek przewijania w poziomie sięga końca najdłuższego wiersza
+        ListBox_Opis.HorizontalExtent = Math.Max(ListBox_Opis.HorizontalExtent, TextRenderer.MeasureText(Wiersz(opis), ListBox_Opis.Font, Size.Empty, Flagi).Width + 4)
         ListBox_Opis.TopIndex = ListBox_Opis.Items.Count - 1
         ListBox_Opis.Refresh()
     End Sub
@@ -33,8 +36,14 @@ Public Class Form_Status
         Dim kolor As Color = e.ForeColor
         If opis.StartsWith("#C") Then kolor = Color.Red
         If opis.StartsWith("#P") Then kolor = Color.DarkOrange
-        If opis.StartsWith("#C") Or opis.StartsWith("#P") Then opis = opis.Substring(2)
         e.DrawBackground()
-        TextRenderer.DrawText(e.Graphics, opis, e.Font, e.Bounds, kolor, TextFormatFlags.Left)
+        TextRenderer.DrawText(e.Graphics, Wiersz(opis), e.Font, New Rectangle(e.Bounds.X, e.Bounds.Y, Math.Max(e.Bounds.Width, ListBox_Opis.HorizontalExtent), e.Bounds.Height), kolor, Flagi)
     End Sub
+
+    ' Opis w jednym wierszu, bez znacznika: łamania wierszy jako spacje, bez zawijania.
+    Private Const Flagi As TextFormatFlags = TextFormatFlags.Left Or TextFormatFlags.SingleLine Or TextFormatFlags.NoPrefix
+    Private Function Wiersz(ByVal opis As String) As String
+        If opis.StartsWith("#C") Or opis.StartsWith("#P") Then opis = opis.Substring(2)
+        Return opis.Replace(vbCrLf, " ").Replace(vbCr, " ").Replace(vbLf, " ")
+    End Function
 End Class
