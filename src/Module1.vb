@@ -71,7 +71,7 @@ Module Module1
                 Return 14
             Case "JN"
                 Return 15
-            Case "MW"""
+            Case "MW"
                 Return 16
             Case "DW"
                 Return 17
