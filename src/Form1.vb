@@ -279,7 +279,7 @@ Public Class Form1
                 Tab_Wyk_Pol_Mes("insert into kontrahent (" & pola_ins & ") values (" & pom_zapytanie & ")", max_ID + 1, "0")
 
                 inne(max_ID + 1, JK_Null(DataRow_ITEM("HANDLOWIEC"), ""), Replace(JK_Null(DataRow_ITEM("KONTO"), ""), "'", " ").Trim, JK_Null(DataRow_ITEM("GRUPA"), ""), JK_Null(DataRow_ITEM("KRAJ_ZAGR"), ""), JK_Null(DataRow_ITEM("termin"), 0))
-                limit_kupiecki(max_ID + 1, JK_Null(DataRow_ITEM("KREDYT"), ""))
+                limit_kupiecki(max_ID + 1, JK_Null(DataRow_ITEM("KREDYT"), 0))
 
                 ile_banki = 1
                 Dim Tabela_banki As DataTable = Tabela_Select("ID_BANKU", "BANKI", "(NUMER_BANKU = '" & Replace(Mid(JK_Null(DataRow_ITEM("KONTO_BANK"), ""), 3, 8), "'", "''") & "')", "", False)
@@ -380,7 +380,7 @@ Public Class Form1
                 Tab_Wyk_Pol_Mes("insert into kontrahent (" & pola_ins & ") values (" & pom_zapytanie & ")", max_ID + 1, "0")
 
                 inne(max_ID + 1, JK_Null(DataRow_ITEM("HANDLOWIEC"), ""), Replace(JK_Null(DataRow_ITEM("KONTO"), ""), "'", " ").Trim, JK_Null(DataRow_ITEM("GRUPA"), ""), JK_Null(DataRow_ITEM("KRAJ_ZAGR"), ""), JK_Null(DataRow_ITEM("termin"), 0))
-                limit_kupiecki(max_ID + 1, JK_Null(DataRow_ITEM("KREDYT"), ""))
+                limit_kupiecki(max_ID + 1, JK_Null(DataRow_ITEM("KREDYT"), 0))
 
                 ile_banki = 1
                 Dim Tabela_banki As DataTable = Tabela_Select("ID_BANKU", "BANKI", "(NUMER_BANKU = '" & Replace(Mid(JK_Null(DataRow_ITEM("KONTO_BANK"), ""), 3, 8), "'", "''") & "')", "", False)
@@ -449,7 +449,7 @@ Public Class Form1
                 TS_Lewy.Refresh()
                 TB_MAX_ID = Tabela_Select("max(id_kontrahenta) as max_ID", "KONTRAHENT", "", "", False)
                 Dim max_ID As Integer = JK_Null(TB_MAX_ID.Rows(0)("max_ID"), 0)
-                pom_Nazwa = Replace(DataRow_ITEM("NAZWA"), "'", " ")
+                pom_Nazwa = Replace(JK_Null(DataRow_ITEM("NAZWA"), ""), "'", " ")
                 pom_Nazwa_1 = Replace(DataRow_ITEM("NAZWA") & Chr(13) & Chr(10) & DataRow_ITEM("NAZWA1"), "'", " ")
                 pom_NR_IDENT = Replace(JK_Null(DataRow_ITEM("NR_IDENT"), ""), "'", " ")
                 pom_UWAGI = Replace(JK_Null(DataRow_ITEM("UWAGI"), ""), "'", " ") & Chr(13) & Chr(10)
@@ -480,7 +480,7 @@ Public Class Form1
                 Tab_Wyk_Pol_Mes("insert into kontrahent (" & pola_ins & ") values (" & pom_zapytanie & ")", max_ID + 1, "0")
 
                 inne(max_ID + 1, JK_Null(DataRow_ITEM("HANDLOWIEC"), ""), Replace(JK_Null(DataRow_ITEM("KONTO"), ""), "'", " ").Trim, JK_Null(DataRow_ITEM("GRUPA"), ""), JK_Null(DataRow_ITEM("KRAJ_ZAGR"), ""), JK_Null(DataRow_ITEM("termin"), 0))
-                limit_kupiecki(max_ID + 1, JK_Null(DataRow_ITEM("KREDYT"), ""))
+                limit_kupiecki(max_ID + 1, JK_Null(DataRow_ITEM("KREDYT"), 0))
 
                 ile_banki = 1
                 Dim Tabela_banki As DataTable = Tabela_Select("ID_BANKU", "BANKI", "(NUMER_BANKU = '" & Replace(Mid(JK_Null(DataRow_ITEM("KONTO_BANK"), ""), 3, 8), "'", "''") & "')", "", False)

@@ -57,7 +57,7 @@ Public Module ModuleTowary
 
                 Max_ID_Towaru = CInt(JK_Null(Module_JK_Tabele.Tabela_Select("max(id_artykulu) as max_ID", "ARTYKUL", "", "", False).Rows(0)("max_ID"), 0))
                 Indeks_Producenta = Replace(Replace(CStr(JK_Null(dr("INDEKS"), "")), "'", "''"), ",", ".")
-                Nazwa_Towaru = Replace(Replace(CStr(JK_Null(dr("NAZWA"), "")), "'", "''"), ",", ".")
+                Nazwa_Towaru = Replace(CStr(JK_Null(dr("NAZWA"), "")), ",", ".")
                 ID_Kategorii = 1
                 Grupa_Towarow = Replace(Replace(CStr(JK_Null(dr("GRUPA_KS"), "")), "'", "''"), ",", ".")
 
@@ -190,7 +190,7 @@ Public Module ModuleTowary
                         ID_Kategorii = 63
                     Case "PIUSI"
                         ID_Kategorii = 64
-                    Case "PL PODPIONÓWKA, TCV"
+                    Case "PL PODPIONÓWKA. TCV"
                         ID_Kategorii = 65
                     Case "PL01 CHŁODNICTWO"
                         ID_Kategorii = 66
@@ -294,7 +294,7 @@ Public Module ModuleTowary
                         ID_Kategorii = 115
                 End Select
 
-                Pola_Outside = (Max_ID_Towaru + 1) & ",1," & ID_Kategorii & ",2,1,'" & Replace(CStr(JK_Null(dr("VAT"), "")), "'", "''") & "','" & Replace(CStr(JK_Null(dr("VAT"), "")), "'", "''") & "',N'" & Mid(Nazwa_Towaru, 1, 40) & "',N'" & Mid(Nazwa_Towaru, 41, 40) & "',N'" & Nazwa_Towaru & "',N'" & Indeks_Producenta.Trim & "','HAN" & Format(Max_ID_Towaru + 1, "00000000") & "','Towar',0.0000,0.0000, Null,'" & Replace(CStr(JK_Null(dr("sww"), "")), "'", "''") & "'," & Replace(CStr(CDbl(JK_Null(dr("waga"), 0))), ",", ".") & ",N'" & Replace(CStr(JK_Null(dr("Uwagi"), "")), "'", "''") & "'"
+                Pola_Outside = (Max_ID_Towaru + 1) & ",1," & ID_Kategorii & ",2,1,'" & Replace(CStr(JK_Null(dr("VAT"), "")), "'", "''") & "','" & Replace(CStr(JK_Null(dr("VAT"), "")), "'", "''") & "',N'" & Replace(Mid(Nazwa_Towaru, 1, 40), "'", "''") & "',N'" & Replace(Mid(Nazwa_Towaru, 41, 40), "'", "''") & "',N'" & Replace(Nazwa_Towaru, "'", "''") & "',N'" & Indeks_Producenta.Trim & "','HAN" & Format(Max_ID_Towaru + 1, "00000000") & "','Towar',0.0000,0.0000, Null,'" & Replace(CStr(JK_Null(dr("sww"), "")), "'", "''") & "'," & Replace(CStr(CDbl(JK_Null(dr("waga"), 0))), ",", ".") & ",N'" & Replace(CStr(JK_Null(dr("Uwagi"), "")), "'", "''") & "'"
 
                 _Form.Tab_Wyk_Pol_Mes("insert into ARTYKUL (" & SearchString & ") values (" & Pola_Outside & ")", Max_ID_Towaru + 1, "0")
 
@@ -307,7 +307,7 @@ Public Module ModuleTowary
 
                 _Form.Tab_Wyk_Pol_Mes("insert into CENA_ARTYKULU (" & SearchString_Ceny & ") values (" & Pola_Outside & ")", Max_ID_Towaru + 1, "0")
 
-                Pola_Outside = (Max_ID_Towaru + 1) & ",2,'" & Replace(CStr(dr("SYM_WAL")), "'", "''") & "'," & Replace(Kurs_Dnia_Przed, ",", ".") & ",0," & Replace(CStr(CDbl(dr("CENA_NETTO"))), ",", ".") & "," & Replace(CStr(CDbl(dr("CENA_BRUT"))), ",", ".") & ",'',1"
+                Pola_Outside = (Max_ID_Towaru + 1) & ",2,'" & Replace(CStr(JK_Null(dr("SYM_WAL"), "")), "'", "''") & "'," & Replace(Kurs_Dnia_Przed, ",", ".") & ",0," & Replace(CStr(CDbl(JK_Null(dr("CENA_NETTO"), 0))), ",", ".") & "," & Replace(CStr(CDbl(JK_Null(dr("CENA_BRUT"), 0))), ",", ".") & ",'',1"
 
                 _Form.Tab_Wyk_Pol_Mes("insert into CENA_ARTYKULU (" & SearchString_Ceny & ") values (" & Pola_Outside & ")", Max_ID_Towaru + 1, "0")
 

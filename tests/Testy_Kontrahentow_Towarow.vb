@@ -4,7 +4,7 @@ Public Class Testy_Kontrahentow_Towarow
 
     Private ReadOnly Pola_Kontrahenta() As String = {"INDEKS:C:10", "NAZWA:C:40", "NAZWA1:C:40", "NR_IDENT:C:13", "UWAGI:C:20", "TEL:C:15", "FAX:C:15", "OPIS1:C:10", "OPIS2:C:10", "OPIS3:C:10", "OPIS4:C:10", "BANK:C:20", "OSOBA1:C:20", "OSOBA2:C:20", "EMAIL:C:30", "DYR_WL:C:20", "ADRES1:C:40", "ADRES2:C:40", "POCHODZ:C:10", "PROFIL:C:10", "PROFIL1:C:10", "HANDLOWIEC:C:5", "KONTO:C:10", "GRUPA:C:10", "KRAJ_ZAGR:C:1", "TERMIN:N:3", "KREDYT:N:10:2", "KONTO_BANK:C:34"}
 
-    Private Function Kontrahent(ByVal indeks As String, ByVal nazwa As String, Optional ByVal handlowiec As String = "GD", Optional ByVal kredyt As Double = 0, Optional ByVal konto_bank As String = "") As Object()
+    Private Function Kontrahent(ByVal indeks As String, ByVal nazwa As String, Optional ByVal handlowiec As String = "GD", Optional ByVal kredyt As Object = 0, Optional ByVal konto_bank As String = "") As Object()
         Return {indeks, nazwa, "", "123-45-67-890", "", "", "", "", "", "", "", "", "", "", "", "", "00-950Warszawa", "ul. Długa 1", "", "", "", handlowiec, "K" & indeks, "HANDEL", "U", 14, kredyt, konto_bank}
     End Function
 
@@ -30,8 +30,9 @@ Public Class Testy_Kontrahentow_Towarow
 
     <Fact>
     Public Sub Dostawcy_z_pliku_w_stronie_852()
-        Zapisz_DBF("_DOSTAW.DBF", Pola_Kontrahenta, {Kontrahent("D1", "Hurtownia Śląsk"), Kontrahent("D2", "Żuraw")}, jezyk:=&H64)
+        Zapisz_DBF("_DOSTAW.DBF", Pola_Kontrahenta, {Kontrahent("D1", "Hurtownia Śląsk"), Kontrahent("D2", "Żuraw", kredyt:=Nothing)}, jezyk:=&H64)
         Migruj(Forma.CheckBox_Kontrahenci, Forma.CheckBox_Dostawcy)
+        ' pusty KREDYT (Żuraw) to brak limitu, import idzie dalej
         Dim k As DataTable = Baza("NAZWA, ODBIORCA, DOSTAWCA, POLE10", "KONTRAHENT", "", "ID_KONTRAHENTA")
         Assert.Equal({"Hurtownia Śląsk", "Żuraw"}, k.Rows.Cast(Of DataRow).Select(Function(w) w("NAZWA")))
         Assert.All(k.Rows.Cast(Of DataRow), Sub(w) Assert.Equal({0L, 1L}, {w("ODBIORCA"), w("DOSTAWCA")}))
@@ -52,17 +53,21 @@ Public Class Testy_Kontrahentow_Towarow
         Wykonaj("insert into DATY_KURSOW (ID_DATY, DATA_NOT) values (1, " & dzien & ")")
         Wykonaj("insert into KURSY_WALUT (ID_DATY, SYM_WALUTY, KURS_SREDNI) values (1, 'EUR', 4.3)")
         Zapisz_DBF("_INDEKSY.DBF", {"INDEKS:C:20", "NAZWA:C:60", "GRUPA_KS:C:20", "VAT:C:2", "SWW:C:10", "WAGA:N:8:3", "UWAGI:C:20", "SYM_WAL:C:3", "CENA_NETTO:N:10:2", "CENA_BRUT:N:10:2"},
-                   {New Object() {"ZAW-1", "Zawór kulowy", "APATOR", "23", "", 1.5, "", "EUR", 10, 12.3}, New Object() {"POMPA-2", "Pompa", "INNA", "8", "", Nothing, "", "PLN", 100, 108}})
+                   {New Object() {"ZAW-1", "Zawór kulowy", "APATOR", "23", "", 1.5, "", "EUR", 10, 12.3}, New Object() {"POMPA-2", "Pompa", "INNA", "8", "", Nothing, "", "PLN", 100, 108},
+                    New Object() {"TCV-3", "Zawór TCV", "PL PODPIONÓWKA, TCV", "8", "", Nothing, "", "", Nothing, Nothing}})
         Migruj(Forma.CheckBox_Towary)
         Dim a As DataTable = Baza("*", "ARTYKUL", "", "ID_ARTYKULU")
-        Assert.Equal(2, a.Rows.Count)
+        Assert.Equal(3, a.Rows.Count)
         Assert.Equal({"ZAW-1", "Zawór kulowy", "23", "HAN00000001"}, {a.Rows(0)("INDEKS_KATALOGOWY"), a.Rows(0)("NAZWA"), a.Rows(0)("VAT_ZAKUPU"), a.Rows(0)("INDEKS_HANDLOWY")})
-        Assert.Equal({5L, 1L}, {a.Rows(0)("ID_KATEGORII"), a.Rows(1)("ID_KATEGORII")})
+        ' grupa z przecinkiem ma swoją kategorię (65)
+        Assert.Equal({5L, 1L, 65L}, {a.Rows(0)("ID_KATEGORII"), a.Rows(1)("ID_KATEGORII"), a.Rows(2)("ID_KATEGORII")})
         Dim c As DataTable = Baza("ID_ARTYKULU, ID_CENY, SYM_WAL, PRZELICZNIK_WAL, CENA_NETTO, CENA_BRUTTO", "CENA_ARTYKULU", "", "ID_ARTYKULU, ID_CENY")
-        Assert.Equal(6, c.Rows.Count)
+        Assert.Equal(9, c.Rows.Count)
         Assert.Equal({2L, "EUR", 4.3, 10.0, 12.3}, {c.Rows(1)("ID_CENY"), c.Rows(1)("SYM_WAL"), c.Rows(1)("PRZELICZNIK_WAL"), c.Rows(1)("CENA_NETTO"), c.Rows(1)("CENA_BRUTTO")})
         ' waluta bez kursu -> 1
         Assert.Equal({"PLN", 1.0, 100.0}, {c.Rows(4)("SYM_WAL"), c.Rows(4)("PRZELICZNIK_WAL"), c.Rows(4)("CENA_NETTO")})
+        ' puste ceny -> 0
+        Assert.Equal({2L, "", 0.0, 0.0}, {c.Rows(7)("ID_CENY"), c.Rows(7)("SYM_WAL"), c.Rows(7)("CENA_NETTO"), c.Rows(7)("CENA_BRUTTO")})
     End Sub
 
     <Fact>
