@@ -190,7 +190,7 @@ Public Module ModuleTowary
                         ID_Kategorii = 63
                     Case "PIUSI"
                         ID_Kategorii = 64
-                    Case "PL PODPIONÓWKA. TCV"
+                    Case "PL PODPIONÓWKA. TCV" ' w pliku "PL PODPIONÓWKA, TCV": przecinek zamieniony wyżej na kropkę
                         ID_Kategorii = 65
                     Case "PL01 CHŁODNICTWO"
                         ID_Kategorii = 66
