@@ -148,6 +148,7 @@ Public Class Form1
     End Sub
     Public Function oddaj_Kontrahenta(_Indeks_Knt, _Nr_system, Optional _czy_rs = False) As Integer
         Dim i As Integer = 0
+        Brak_KNT_Uwagi = "" ' uwagi brakującego kontrahenta należą tylko do dokumentu tego wyszukania
         If IsDBNull(_Indeks_Knt) = False Then
             If _Indeks_Knt.ToString.Trim <> "" Then
                 Dim TB As DataTable = Tabela_Select("id_kontrahenta", "KONTRAHENT", "pole10 = '" & Replace(Replace(_Indeks_Knt, "'", "''"), ",", ".") & "'", "", False)

@@ -74,7 +74,6 @@ Module ModuleFS_PA
 
                 Dim ID_Kontrahenta As Integer = _Form.oddaj_Kontrahenta(JK_Null(Pozycja_FS.Item("INDEKS_KON"), ""), Pozycja_FS.Item("NR_SYSTEM"), _CO = "RS")
 
-                Brak_KNT_Uwagi = ""
                 If Brak_KNT = True Then
                     Brak_KNT_Uwagi = Pozycja_FS.Item("PLATNIK") & vbCrLf & Pozycja_FS.Item("ADRES1") & vbCrLf & Pozycja_FS.Item("ADRES2") & vbCrLf & Pozycja_FS.Item("UWAGI") & vbCrLf & Pozycja_FS.Item("UWAGI1")
                     Brak_KNT = False

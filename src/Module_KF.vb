@@ -93,7 +93,6 @@ Module Module_KF
 
 
                 Dim Id_Kon As Integer = _Form.oddaj_Kontrahenta(JK_Null(Wiersz("INDEKS_KON")), Wiersz("NR_SYSTEM")) 'odszukanie kontrahenta
-                Brak_KNT_Uwagi = ""
                 If Brak_KNT Then
                     Brak_KNT_Uwagi = Wiersz("PLATNIK") & vbCrLf & Wiersz("ADRES1") & vbCrLf & Wiersz("ADRES2")
 

@@ -112,7 +112,6 @@ Module Module_PZ
                 Dim ID_Kontrahenta As Integer = _Form.oddaj_Kontrahenta(JK_Null(Pozycja_PZ.Item("INDEKS_KON"), ""), Pozycja_PZ.Item("NR_SYSTEM"), False)
 
 
-                Brak_KNT_Uwagi = ""
                 If Brak_KNT = True Then
                     Brak_KNT_Uwagi = Pozycja_PZ.Item("PLATNIK") & vbCrLf & Pozycja_PZ.Item("ADRES1") & vbCrLf & Pozycja_PZ.Item("ADRES2") & vbCrLf & Pozycja_PZ.Item("UWAGI") & vbCrLf & Pozycja_PZ.Item("UWAGI1")
                     Brak_KNT = False
