@@ -100,10 +100,10 @@ Module ModuleFS_PA
                     sql = sql + "exec JL_DodajDokumentHandlowy_Server " & _Form.pom_idfirmy & ", " & _Form.pom_IdMagazynu & ", " & TypDokumentu_pom & ", " & DataPrzeksiegowania_pom & ", " & ID_Kontrahenta & ", " & _Form.pom_IdUzytkownika & ", @WYROZNIK, @id_dok_handlowego OUTPUT" & vbCrLf
                     sql = sql + "select  @id_dok_handlowego as id_dok_handlowego" & vbCrLf
 
-                    Dim tabela6 As DataTable = Tabela_WykonajPolecenie_ExecuteReader(sql, False)
-                    If Not (IsNothing(tabela6) = True) Then
+                    Dim tabela_wynik As DataTable = Tabela_WykonajPolecenie_ExecuteReader(sql, False)
+                    If Not (IsNothing(tabela_wynik) = True) Then
 
-                        Dim id_dok_handlowego As Integer = tabela6.Rows(0).Item("id_dok_handlowego")
+                        Dim id_dok_handlowego As Integer = tabela_wynik.Rows(0).Item("id_dok_handlowego")
 
                         Parametry.Clear()
                         Parametry.AddWithValue("@NR_SYSTEM", Pozycja_FS.Item("NR_SYSTEM"))

@@ -60,9 +60,9 @@ Module Module_PZ
         Dim tab_PZ As DataTable = Tabela_Select("*", "JK_PZ", "", Rejestr_Odczytaj("Sortowanie").ToString.Trim, False)
         Dim tab_PZ_L As DataTable
 
-        Dim indeks_k As String = ""
+        Dim cena_netto As String = ""
         Dim ilosc As String = ""
-        Dim cenazus As String = ""
+        Dim cena_brutto As String = ""
 
         If tab_PZ.Rows.Count > 0 Then
 
@@ -73,20 +73,20 @@ Module Module_PZ
             _Form.TSL_Status.Visible = True
             _Form.TS_Lewy.Refresh()
 
-            Dim tab_ID_PRCW As DataTable = Tabela_Select("isnull(id_pracownika,0) as id_pracownika", "pracownik", "id_uzytkownika = " & _Form.pom_IdUzytkownika, "", False)
-            Dim ID_PRCWNICY As Integer = 0
-            If tab_ID_PRCW.Rows.Count > 0 Then
-                ID_PRCWNICY = tab_ID_PRCW.Rows(0).Item("id_pracownika")
+            Dim Tabela_Pracownikow As DataTable = Tabela_Select("isnull(id_pracownika,0) as id_pracownika", "pracownik", "id_uzytkownika = " & _Form.pom_IdUzytkownika, "", False)
+            Dim IdPracownika As Integer = 0
+            If Tabela_Pracownikow.Rows.Count > 0 Then
+                IdPracownika = Tabela_Pracownikow.Rows(0).Item("id_pracownika")
             End If
 
-            Dim operator_baza As String = Tabela_Select("wartosc", "dbo.interfirmapozycja WITH (NOLOCK)", "id_firmy = " & _Form.pom_idfirmy & " and id_pozycji = 7", "", False).Rows(0).Item("wartosc")
-            Dim new_id_magazynu As Integer = Tabela_Select("id_typu", "typ_dokumentu_magazynowego", "sygnatura = 'PZ' and ID_FIRMY = " & _Form.pom_idfirmy, "", False).Rows(0).Item("id_typu")
+            Dim Forma_Platnosci_pom As String = Tabela_Select("wartosc", "dbo.interfirmapozycja WITH (NOLOCK)", "id_firmy = " & _Form.pom_idfirmy & " and id_pozycji = 7", "", False).Rows(0).Item("wartosc")
+            Dim id_typu As Integer = Tabela_Select("id_typu", "typ_dokumentu_magazynowego", "sygnatura = 'PZ' and ID_FIRMY = " & _Form.pom_idfirmy, "", False).Rows(0).Item("id_typu")
 
-            Dim VLM As Integer = 1
-            Dim tab_VLM As DataTable = Tabela_Select("convert(int, WARTOSC)", "dbo.INTERUZYTKOWNIKPOZYCJA WITH (NOLOCK)", "id_firmy = " & _Form.pom_idfirmy & " and ID_Uzytkownika = " & _Form.pom_IdUzytkownika & " and id_pozycji = 200", "", False)
+            Dim IdOkrTotalu As Integer = 1
+            Dim Tabela_Pol_Okr As DataTable = Tabela_Select("convert(int, WARTOSC)", "dbo.INTERUZYTKOWNIKPOZYCJA WITH (NOLOCK)", "id_firmy = " & _Form.pom_idfirmy & " and ID_Uzytkownika = " & _Form.pom_IdUzytkownika & " and id_pozycji = 200", "", False)
 
-            If tab_VLM.Rows.Count > 0 Then
-                VLM = tab_VLM.Rows(0).Item(0)
+            If Tabela_Pol_Okr.Rows.Count > 0 Then
+                IdOkrTotalu = Tabela_Pol_Okr.Rows(0).Item(0)
             End If
 
 
@@ -130,16 +130,16 @@ Module Module_PZ
                 Else
 
                     Dim Data_Dokumentu As Date = Pozycja_PZ.Item("data")
-                    Dim bad As Double = Data_Dokumentu.AddDays(-2).ToOADate + 36163
+                    Dim DATA_MSS As Double = Data_Dokumentu.AddDays(-2).ToOADate + 36163
 
                     sql = "Declare @id_powst_dokumentu numeric" & vbCrLf
-                    sql = sql + "exec AP_DodajWTleDokMag_Server " & _Form.pom_idfirmy & ", Null, " & _Form.pom_IdMagazynu & ", " & bad & ", " & new_id_magazynu & ", " & ID_Kontrahenta & ", 1, 0, 'PZ', 'Z', 'Netto', " & _Form.pom_IdUzytkownika & ", @id_powst_dokumentu OUTPUT" & vbCrLf
+                    sql = sql + "exec AP_DodajWTleDokMag_Server " & _Form.pom_idfirmy & ", Null, " & _Form.pom_IdMagazynu & ", " & DATA_MSS & ", " & id_typu & ", " & ID_Kontrahenta & ", 1, 0, 'PZ', 'Z', 'Netto', " & _Form.pom_IdUzytkownika & ", @id_powst_dokumentu OUTPUT" & vbCrLf
                     sql = sql + "select  @id_powst_dokumentu as id_powst_dokumentu" & vbCrLf
 
-                    Dim tabela6 As DataTable = Tabela_WykonajPolecenie_ExecuteReader(sql, False)
-                    If Not (IsNothing(tabela6) = True) Then
+                    Dim tabela_wynik As DataTable = Tabela_WykonajPolecenie_ExecuteReader(sql, False)
+                    If Not (IsNothing(tabela_wynik) = True) Then
 
-                        Dim id_powst_dokumentu As Integer = tabela6.Rows(0).Item("id_powst_dokumentu")
+                        Dim id_powst_dokumentu As Integer = tabela_wynik.Rows(0).Item("id_powst_dokumentu")
 
                         tab_PZ_L = Tabela_Select("*", "JK_PZ_LIST", " NR_SYSTEM = " & Liczba_SQL(Pozycja_PZ.Item("NR_SYSTEM")), "", False)
 
@@ -156,9 +156,9 @@ Module Module_PZ
 
                                 If tab_ID.Rows.Count > 0 Then
 
-                                    Dim Numer_Indeksu As Object = tab_ID.Rows(0).Item("IdArtykulu")
+                                    Dim Id_Artykulu As Object = tab_ID.Rows(0).Item("IdArtykulu")
 
-                                    indeks_k = Liczba_SQL(Pozycja_PZ_L.Item("CENA_PRZ"))
+                                    cena_netto = Liczba_SQL(Pozycja_PZ_L.Item("CENA_PRZ"))
 
                                     suma_netto = suma_netto + (Pozycja_PZ_L.Item("CENA_PRZ") * Pozycja_PZ_L.Item("ilosc"))
 
@@ -188,17 +188,17 @@ Module Module_PZ
                                     Dim do_dodania_vat As Integer
                                     do_dodania_vat = IIf(temp_VAT = "ZW" Or temp_VAT = "WN" Or temp_VAT = "", 0, temp_VAT)
 
-                                    cenazus = Replace(Math.Round(Pozycja_PZ_L.Item("CENA_PRZ") * (1 + do_dodania_vat / 100), 2), ",", ".")
+                                    cena_brutto = Replace(Math.Round(Pozycja_PZ_L.Item("CENA_PRZ") * (1 + do_dodania_vat / 100), 2), ",", ".")
 
                                     suma_brutto = suma_brutto + (Math.Round(Pozycja_PZ_L.Item("CENA_PRZ") * (1 + do_dodania_vat / 100), 2) * Pozycja_PZ_L.Item("ilosc"))
 
-                                    Module1.dodaj_pozycje_do_pom_tab_VAT(pom_tab_VAT, CDbl(Replace(indeks_k, ".", ",")) * Pozycja_PZ_L.Item("ilosc"), do_dodania_vat)
+                                    Module1.dodaj_pozycje_do_pom_tab_VAT(pom_tab_VAT, CDbl(Replace(cena_netto, ".", ",")) * Pozycja_PZ_L.Item("ilosc"), do_dodania_vat)
 
                                     ilosc = Liczba_SQL(Pozycja_PZ_L.Item("ilosc"))
                                     Dim Jednostka As String = Replace(Pozycja_PZ_L.Item("NAZWA_J_M"), ",", ".")
 
                                     sql = "Declare @r_id_poz_dok numeric, @skrot_jedn varchar(5), @przelicznik int, @KodVatZakupu varchar(5), @CenaNettoZakupu decimal(16,2), @CenaBruttoZakupu decimal(16,2), @wartosc_pozycji_netto decimal(14,2), @wartosc_pozycji_brutto decimal(14,2), @err_cichy varchar(255), @ret tinyint" & vbCrLf
-                                    sql = sql + "exec  JL_ZatwierdzPozycje_Server " & id_powst_dokumentu & ", null, " & Numer_Indeksu & ", 'P', 'T', '" & Replace(Jednostka, "'", "''") & "', 1, " & ilosc & ", '" & do_dodania_vat & "', " & indeks_k & ", " & cenazus & ", 0, 0, 0, 2, 0, 2, 'FIFO', 1, " & bad & ", 'Z', 0, 0, '', '', 0, 0, 0, @wartosc_pozycji_netto OUTPUT, @wartosc_pozycji_brutto OUTPUT, @r_id_poz_dok OUTPUT, 0, @err_cichy OUTPUT, 'k',0" & vbCrLf
+                                    sql = sql + "exec  JL_ZatwierdzPozycje_Server " & id_powst_dokumentu & ", null, " & Id_Artykulu & ", 'P', 'T', '" & Replace(Jednostka, "'", "''") & "', 1, " & ilosc & ", '" & do_dodania_vat & "', " & cena_netto & ", " & cena_brutto & ", 0, 0, 0, 2, 0, 2, 'FIFO', 1, " & DATA_MSS & ", 'Z', 0, 0, '', '', 0, 0, 0, @wartosc_pozycji_netto OUTPUT, @wartosc_pozycji_brutto OUTPUT, @r_id_poz_dok OUTPUT, 0, @err_cichy OUTPUT, 'k',0" & vbCrLf
 
                                     sql = sql + "Update POZYCJA_DOKUMENTU_MAGAZYNOWEGO set ID_POZ_ORYGINALNEJ = @r_id_poz_dok, ID_OST_KOREKTY = @r_id_poz_dok, ID_POZ_KORYGOWANEJ = @r_id_poz_dok, ID_POW_KOREKTY = @r_id_poz_dok, FLAGA_STANU = 0 from pozycja_dokumentu_magazynowego p where p.id_poz_dok_mag = @r_id_poz_dok" & vbCrLf
 
@@ -223,10 +223,10 @@ Module Module_PZ
                             Next
 
                             Dim sql_1 As String = "Declare @Wynik1 varchar(255), @suma_netto decimal(16,2), @suma_brutto decimal(16,2), @errmsg varchar(255), @num_format varchar(50), @okresnumeracji tinyint, @parametr1 tinyint, @parametr2 tinyint" + vbCrLf
-                            sql_1 = sql_1 + "exec JL_PobierzFormatNumeracji_Server " & _Form.pom_idfirmy & ", 1, " & new_id_magazynu & ", " & _Form.pom_IdMagazynu & ", @num_format OUTPUT, @okresnumeracji OUTPUT, @parametr1 OUTPUT, @parametr2 OUTPUT " & vbCrLf
+                            sql_1 = sql_1 + "exec JL_PobierzFormatNumeracji_Server " & _Form.pom_idfirmy & ", 1, " & id_typu & ", " & _Form.pom_IdMagazynu & ", @num_format OUTPUT, @okresnumeracji OUTPUT, @parametr1 OUTPUT, @parametr2 OUTPUT " & vbCrLf
 
 
-                            sql_1 = sql_1 + "exec  JL_ZatwierdzDokumentMagazynowy_Server " & id_powst_dokumentu & ", " & new_id_magazynu & ", 'PZ', " & bad & "," & ID_Kontrahenta & "," & _Form.pom_IdMagazynu & ", 1, 0, " & Replace(suma_netto, ",", ".") & ", " & Module1.podsumuj_pozycje_do_pom_tab_VAT(pom_tab_VAT, "Netto") & ", null, '<auto>', @num_format, @okresnumeracji, @parametr1, @parametr2, " & _Form.pom_idfirmy & ", " & _Form.pom_IdMagazynu & ", 'Netto', 0, 0, 0, 0, 0, 0, 0, 0, " & _Form.pom_IdUzytkownika & ", " & Oddaj_Handlowca(JK_Null(Pozycja_PZ.Item("OPERATOR"), "")) & ", '" & Replace(JK_Null(Pozycja_PZ.Item("NR_FK"), "").ToString.Trim, "'", "''") & vbCrLf & Replace(Brak_KNT_Uwagi, "'", "''") & "', 0, '', 0, @errmsg OUTPUT " & vbCrLf
+                            sql_1 = sql_1 + "exec  JL_ZatwierdzDokumentMagazynowy_Server " & id_powst_dokumentu & ", " & id_typu & ", 'PZ', " & DATA_MSS & "," & ID_Kontrahenta & "," & _Form.pom_IdMagazynu & ", 1, 0, " & Replace(suma_netto, ",", ".") & ", " & Module1.podsumuj_pozycje_do_pom_tab_VAT(pom_tab_VAT, "Netto") & ", null, '<auto>', @num_format, @okresnumeracji, @parametr1, @parametr2, " & _Form.pom_idfirmy & ", " & _Form.pom_IdMagazynu & ", 'Netto', 0, 0, 0, 0, 0, 0, 0, 0, " & _Form.pom_IdUzytkownika & ", " & Oddaj_Handlowca(JK_Null(Pozycja_PZ.Item("OPERATOR"), "")) & ", '" & Replace(JK_Null(Pozycja_PZ.Item("NR_FK"), "").ToString.Trim, "'", "''") & vbCrLf & Replace(Brak_KNT_Uwagi, "'", "''") & "', 0, '', 0, @errmsg OUTPUT " & vbCrLf
                             Brak_KNT_Uwagi = ""
                             _Form.Tab_Wyk_Pol_Mes(sql_1, Pozycja_PZ.Item("NR_SYSTEM"), "0")
                         Else
