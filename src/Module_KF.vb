@@ -49,9 +49,9 @@ Module Module_KF
         Polecenie_SQL = Polecenie_SQL & "SELECT * into JK_KF_VAT FROM OPENROWSET('MSDASQL','Driver={Microsoft dBASE Driver (*.dbf)};DBQ=" & JK_Rejestry.Rejestr_Odczytaj("Katalog z plikami DBF").ToString.Trim & "','SELECT * FROM " & JK_Rejestry.Rejestr_Odczytaj("Plik _KF_VAT.DBF").ToString.Trim & "');" & vbCrLf
         Tabela_WykonajPolecenie(Polecenie_SQL)
 
-        Dim Tabela_A As DataTable = Tabela_Select("top(" & Form1.NumericUpDown1.Value & ") PERCENT *", "JK_KF", "", JK_Rejestry.Rejestr_Odczytaj("Sortowanie").ToString.Trim)
-        If Tabela_A.Rows.Count > 0 Then
-            Dim LimitWierszy As Integer = Tabela_A.Rows.Count
+        Dim Tabela_KF As DataTable = Tabela_Select("top(" & Form1.NumericUpDown1.Value & ") PERCENT *", "JK_KF", "", JK_Rejestry.Rejestr_Odczytaj("Sortowanie").ToString.Trim)
+        If Tabela_KF.Rows.Count > 0 Then
+            Dim LimitWierszy As Integer = Tabela_KF.Rows.Count
             Dim Licznik As Integer = 0
             _Form.TSL_Status.Text = "Import dokumentów KF (0 z " & LimitWierszy & ")..."
             _Form.TSL_Status.Visible = True
@@ -73,10 +73,10 @@ Module Module_KF
             ''''''''''''''petla dla jednego dokumentu z CDN'''''''''''
             ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
 
-            Dim ID_Ost_Idokumentu As Integer = 0
+            Dim ID_Ost_Dokumentu As Integer = 0
             Dim poprzedni_doc As Integer = 0
-            For Each Wiersz As DataRow In Tabela_A.Rows
-                Dim Tabela_Zapytania As New ArrayList
+            For Each Wiersz As DataRow In Tabela_KF.Rows
+                Dim pom_tab_VAT As New ArrayList
                 Licznik = Licznik + 1
                 If _Form.demo Then
                     If Licznik > 50 Then
@@ -105,11 +105,11 @@ Module Module_KF
                 Forma_Platnosci_pom2 = IIf(JK_Null(Wiersz("PLAT_BIEZ"), "").ToString.Trim <> "" And JK_Null(Wiersz("SPOS_ZAP"), "").ToString.Trim = "", "gotówka", "przelew")
 
                 Dim ID_Subiektu As Integer = 0
-                Dim Id_Ost_Idokumentu2 As Integer = 0
+                Dim ID_Korygowanego As Integer = 0
                 Dim rs_pom1 As DataTable = Tabela_Select("ID_DOKUMENTU_HANDLOWEGO", "DOKUMENT_HANDLOWY", "(WYROZNIK = '" & Replace(Replace(JK_Null(Wiersz("NR_FK"), ""), "'", "''"), ",", ".").Trim & "')")
                 If rs_pom1.Rows.Count > 0 Then
                     ID_Subiektu = rs_pom1.Rows(0)("ID_DOKUMENTU_HANDLOWEGO")
-                    Id_Ost_Idokumentu2 = ID_Subiektu
+                    ID_Korygowanego = ID_Subiektu
                     If JK_Null(Wiersz("NR_KOR")).ToString.Trim <> "" Then 'to jest korekta
                         Dim NrKor As Integer
                         NrKor = Mid(JK_Null(Wiersz("NR_KOR")).ToString.Trim, 1, InStr(JK_Null(Wiersz("NR_KOR")).ToString.Trim, "/") - 1)
@@ -118,7 +118,7 @@ Module Module_KF
                         Dim rs_pom2 As DataTable = Tabela_Select("ID_DOKUMENTU_HANDLOWEGO, NUMER", "DOKUMENT_HANDLOWY", "(NUMER like 'FK/" & Format(NrKor, "000000") & Replace(Seria, "'", "''") & "')")
                         If rs_pom2.Rows.Count > 0 Then
                             If rs_pom2.Rows(0)("ID_DOKUMENTU_HANDLOWEGO") <> ID_Subiektu Then
-                                Id_Ost_Idokumentu2 = rs_pom2.Rows(0)("ID_DOKUMENTU_HANDLOWEGO") 'to jest korekta do korekty
+                                ID_Korygowanego = rs_pom2.Rows(0)("ID_DOKUMENTU_HANDLOWEGO") 'to jest korekta do korekty
                                 If Not _Form.Form_Status.Visible Then
                                     _Form.Form_Status = New Form_Status
                                     _Form.Form_Status.Show()
@@ -128,13 +128,13 @@ Module Module_KF
                             End If
                         End If
                     End If
-                    Dim Zapytanie_Korekty As String = " EXEC dbo.JL_DodajDokumentKorekty " & Id_Ost_Idokumentu2 & "," & ID_Subiektu & "," & DataPrzeksiegowania_pom & "," & Id_Kon & "," & Id_Kon & "," & _Form.pom_idfirmy & "," & _Form.pom_IdMagazynu & "," & TypDokumentu_pom & "," & _Form.pom_IdUzytkownika & vbCrLf 'dodanie dokumentu
+                    Dim Zapytanie_Korekty As String = " EXEC dbo.JL_DodajDokumentKorekty " & ID_Korygowanego & "," & ID_Subiektu & "," & DataPrzeksiegowania_pom & "," & Id_Kon & "," & Id_Kon & "," & _Form.pom_idfirmy & "," & _Form.pom_IdMagazynu & "," & TypDokumentu_pom & "," & _Form.pom_IdUzytkownika & vbCrLf 'dodanie dokumentu
                     _Form.Tab_Wyk_Pol_Mes(Zapytanie_Korekty, Wiersz("NR_SYSTEM"), "0")
 
                     Dim Tabela_Id_Ost_Dokumentu As DataTable = Tabela_Select("top(1) ID_DOKUMENTU_HANDLOWEGO", "DOKUMENT_HANDLOWY", "", "ID_DOKUMENTU_HANDLOWEGO DESC")
                     If Tabela_Id_Ost_Dokumentu.Rows.Count > 0 Then
-                        If ID_Ost_Idokumentu <> Tabela_Id_Ost_Dokumentu.Rows(0)("ID_DOKUMENTU_HANDLOWEGO") Then
-                            ID_Ost_Idokumentu = Tabela_Id_Ost_Dokumentu.Rows(0)("ID_DOKUMENTU_HANDLOWEGO")
+                        If ID_Ost_Dokumentu <> Tabela_Id_Ost_Dokumentu.Rows(0)("ID_DOKUMENTU_HANDLOWEGO") Then
+                            ID_Ost_Dokumentu = Tabela_Id_Ost_Dokumentu.Rows(0)("ID_DOKUMENTU_HANDLOWEGO")
 
                             Dim wartosc_netto_pom As Double = 0
                             Dim wartosc_brutto_pom As Double = 0
@@ -177,15 +177,15 @@ Module Module_KF
                                         Dim Ilosc_poz_pom As String = Replace(Wiersz_Pozycja("ilosc"), ",", ".")
                                         wartosc_netto_pom = wartosc_netto_pom + ((Wiersz_Pozycja("POPRZ_CENA") * Wiersz_Pozycja("OLD_ILOSC")) - (Wiersz_Pozycja("CENA_SPRZ") * Wiersz_Pozycja("ilosc")))
                                         wartosc_brutto_pom = wartosc_brutto_pom + ((Math.Round(Wiersz_Pozycja("POPRZ_CENA") * (1 + Stawka_VAT_n / 100), 2) * Wiersz_Pozycja("OLD_ILOSC")) - (Math.Round(Wiersz_Pozycja("CENA_SPRZ") * (1 + Stawka_VAT_n / 100), 2) * Wiersz_Pozycja("ilosc")))
-                                        dodaj_pozycje_do_pom_tab_VAT(Tabela_Zapytania, (Wiersz_Pozycja("POPRZ_CENA") * Wiersz_Pozycja("OLD_ILOSC")) - (Wiersz_Pozycja("CENA_SPRZ") * Wiersz_Pozycja("ilosc")), Stawka_VAT_n)
-                                        Dim Menu_Pom As String = Replace(Wiersz_Pozycja("NAZWA_J_M"), ",", ".")
+                                        dodaj_pozycje_do_pom_tab_VAT(pom_tab_VAT, (Wiersz_Pozycja("POPRZ_CENA") * Wiersz_Pozycja("OLD_ILOSC")) - (Wiersz_Pozycja("CENA_SPRZ") * Wiersz_Pozycja("ilosc")), Stawka_VAT_n)
+                                        Dim Jednostka As String = Replace(Wiersz_Pozycja("NAZWA_J_M"), ",", ".")
                                         Dim Tabela_Poz_KOR As DataTable = Tabela_Select("ID_POZ_DOK_MAG, ID_DOK_MAGAZYNOWEGO", "POZYCJA_DOKUMENTU_MAGAZYNOWEGO", "(ID_DOK_HANDLOWEGO = " & ID_Subiektu & ") AND (ID_ARTYKULU =  " & Id_art & " )")
 
                                         If Tabela_Poz_KOR.Rows.Count > 0 Then
 
                                             Dim Tajmer_pom As Date = Now
                                             Dim ID_pozycji_Subiekta As Integer = Tabela_Poz_KOR.Rows(0)("ID_POZ_DOK_MAG")
-                                            Dim zapytanie As String = "update POZYCJA_DOKUMENTU_MAGAZYNOWEGO set ilosc=" & Ilosc_poz_pom & ", CENA_NETTO=" & cena_sprz & ", CENA_BRUTTO=" & Cena_Brutto_pom & ",CENA_NETTO_WAL=" & cena_sprz & ", CENA_BRUTTO_WAL=" & Cena_Brutto_pom & "  where ID_DOK_HANDLOWEGO=" & ID_Ost_Idokumentu & " and ID_ARTYKULU=" & Id_art
+                                            Dim zapytanie As String = "update POZYCJA_DOKUMENTU_MAGAZYNOWEGO set ilosc=" & Ilosc_poz_pom & ", CENA_NETTO=" & cena_sprz & ", CENA_BRUTTO=" & Cena_Brutto_pom & ",CENA_NETTO_WAL=" & cena_sprz & ", CENA_BRUTTO_WAL=" & Cena_Brutto_pom & "  where ID_DOK_HANDLOWEGO=" & ID_Ost_Dokumentu & " and ID_ARTYKULU=" & Id_art
                                             _Form.Tab_Wyk_Pol_Mes(zapytanie, Wiersz_Pozycja("NR_SYSTEM"), -1)
 
 
@@ -216,16 +216,16 @@ Module Module_KF
                             'zaktualizowanie wartosci dokumentu
                             Polecenie_SQL = "declare   @id_kasy int , @forma_platnosci varchar(10), @id_k_p  int , @termin_zobowiazan int , @num_format varchar(50), @num_okresnumeracji tinyint,   @num_auto TinyInt , @num_niezalezna TinyInt , @suma_netto decimal(14,2),@suma_brutto decimal(14,2),@suma_netto_wal decimal(14,2),@suma_brutto_wal decimal(14,2)" & vbCrLf
                             Polecenie_SQL = Polecenie_SQL & "EXEC dbo.JL_PobierzFormatNumeracji_Server    " & _Form.pom_idfirmy & ",4," & TypDokumentu_pom & "," & _Form.pom_IdMagazynu & ",@num_format OUTPUT,@num_okresnumeracji OUTPUT,@num_auto OUTPUT,@num_niezalezna OUTPUT" & vbCrLf
-                            Polecenie_SQL = Polecenie_SQL & "EXEC dbo.JL_SumujDokumentKorekty_Server     " & ID_Ost_Idokumentu & ",'s','Netto',0,@suma_netto OUTPUT,@suma_brutto OUTPUT,@suma_netto_wal OUTPUT,@suma_brutto_wal OUTPUT" & vbCrLf
+                            Polecenie_SQL = Polecenie_SQL & "EXEC dbo.JL_SumujDokumentKorekty_Server     " & ID_Ost_Dokumentu & ",'s','Netto',0,@suma_netto OUTPUT,@suma_brutto OUTPUT,@suma_netto_wal OUTPUT,@suma_brutto_wal OUTPUT" & vbCrLf
 
                             Polecenie_SQL = Polecenie_SQL & "SELECT" & vbTab & "@suma_netto as N'@suma_netto',@suma_brutto as N'@suma_brutto'" & vbCrLf
 
-                            Polecenie_SQL = Polecenie_SQL & "EXEC dbo.JL_ZatwierdzDokumentHandlowy_Server " & ID_Ost_Idokumentu & "," & TypDokumentu_pom & ",'',  @num_format,@num_okresnumeracji,@num_auto,@num_niezalezna," & _Form.pom_idfirmy & "," & _Form.pom_IdMagazynu & ",'" & Forma_Platnosci_pom2 & "','" & Forma_Platnosci_pom & "'," & DataPrzeksiegowania_pom & "," & DataPrzeksiegowania_pom & "," & DataPrzeksiegowania_pom & "," & Id_Kon & "," & Id_Kon & ",'', '" & Replace(Brak_KNT_Uwagi, "'", "''") & "',0,2," & DataTerminuPlatnosci_pom & ",0,0,0,@suma_netto,2,@suma_brutto," & IIf(JK_Null(Wiersz("WALUTA")).ToString.Trim = "", 0, 1) & ",'" & Replace(JK_Null(Wiersz("WALUTA")).ToString.Trim, "'", "''") & "'," & IIf(JK_Null(Wiersz("WALUTA")) = "", 1, Replace(CDbl(JK_Null(Wiersz("kurs"), 1)), ",", ".")) & "," & DataPrzeksiegowania_pom & ",0,0, 's', '" & TypCeny & "', 'FIFO',0," & Id_Ost_Idokumentu2 & ",0," & IdOkrTotalu & "," & Oddaj_Handlowca(JK_Null(Wiersz("OPERATOR"))) & ",0,0,0,1,0,0,0" & vbCrLf
+                            Polecenie_SQL = Polecenie_SQL & "EXEC dbo.JL_ZatwierdzDokumentHandlowy_Server " & ID_Ost_Dokumentu & "," & TypDokumentu_pom & ",'',  @num_format,@num_okresnumeracji,@num_auto,@num_niezalezna," & _Form.pom_idfirmy & "," & _Form.pom_IdMagazynu & ",'" & Forma_Platnosci_pom2 & "','" & Forma_Platnosci_pom & "'," & DataPrzeksiegowania_pom & "," & DataPrzeksiegowania_pom & "," & DataPrzeksiegowania_pom & "," & Id_Kon & "," & Id_Kon & ",'', '" & Replace(Brak_KNT_Uwagi, "'", "''") & "',0,2," & DataTerminuPlatnosci_pom & ",0,0,0,@suma_netto,2,@suma_brutto," & IIf(JK_Null(Wiersz("WALUTA")).ToString.Trim = "", 0, 1) & ",'" & Replace(JK_Null(Wiersz("WALUTA")).ToString.Trim, "'", "''") & "'," & IIf(JK_Null(Wiersz("WALUTA")) = "", 1, Replace(CDbl(JK_Null(Wiersz("kurs"), 1)), ",", ".")) & "," & DataPrzeksiegowania_pom & ",0,0, 's', '" & TypCeny & "', 'FIFO',0," & ID_Korygowanego & ",0," & IdOkrTotalu & "," & Oddaj_Handlowca(JK_Null(Wiersz("OPERATOR"))) & ",0,0,0,1,0,0,0" & vbCrLf
                             Brak_KNT_Uwagi = ""
                             _Form.Tab_Wyk_Pol_Mes(Polecenie_SQL, Wiersz("NR_SYSTEM"), "0")
 
                             'zaktualizowanie wartości netto waluta na 0
-                            Polecenie_SQL = "update DOKUMENT_HANDLOWY set  WARTOSC_NETTO_WAL=0, WARTOSC_BRUTTO_WAL=0 where LTRIM(RTRIM(SYM_WAL))='' and ID_DOKUMENTU_HANDLOWEGO=" & ID_Ost_Idokumentu
+                            Polecenie_SQL = "update DOKUMENT_HANDLOWY set  WARTOSC_NETTO_WAL=0, WARTOSC_BRUTTO_WAL=0 where LTRIM(RTRIM(SYM_WAL))='' and ID_DOKUMENTU_HANDLOWEGO=" & ID_Ost_Dokumentu
                             _Form.Tab_Wyk_Pol_Mes(Polecenie_SQL, Wiersz("NR_SYSTEM"), "0")
                         End If
                     End If
