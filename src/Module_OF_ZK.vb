@@ -73,20 +73,20 @@ Module Module_OF_ZK
 
             Dim DV_Opiekun As DataTable = JK_Biblioteka_1.Module_JK_Tabele.Tabela_Select("isnull(id_pracownika,0) as id_pracownika", "pracownik", "id_uzytkownika = " & _Form.pom_IdUzytkownika, "", False)
             Dim Id_pracownika As Integer = 0
-            If DV_Opiekun.Rows.Count > 0 Then Id_pracownika = CType(DV_Opiekun.Rows(0)("id_pracownika"), Integer)
+            If DV_Opiekun.Rows.Count > 0 Then Id_pracownika = DV_Opiekun.Rows(0)("id_pracownika")
             ' A row with id_pozycji = 7 must exist for the company, otherwise Rows(0) throws
             ' before any document is imported.
-            Dim Wartosc_interfirmapozycja7 As String = CType(JK_Biblioteka_1.Module_JK_Tabele.Tabela_Select("wartosc", "dbo.interfirmapozycja WITH (NOLOCK)", "id_firmy = " & _Form.pom_idfirmy & " and id_pozycji = 7", "", False).Rows(0)("wartosc"), String)
+            Dim Forma_Platnosci_pom As String = JK_Biblioteka_1.Module_JK_Tabele.Tabela_Select("wartosc", "dbo.interfirmapozycja WITH (NOLOCK)", "id_firmy = " & _Form.pom_idfirmy & " and id_pozycji = 7", "", False).Rows(0)("wartosc")
 
 
             Dim DV_IdTypuDokumentu As DataTable = JK_Biblioteka_1.Module_JK_Tabele.Tabela_Select("id_typu", "typ_dokumentu_magazynowego", "sygnatura = 'ZO' and ID_FIRMY = " & _Form.pom_idfirmy, "", False)
             ' Both OF and ZK documents are confirmed with the 'ZO' document type. Rows(0) throws
             ' if the company has no such type.
-            Dim Id_Typu_Dokument_ZO As Integer = CType(DV_IdTypuDokumentu.Rows(0)("id_typu"), Integer)
-            Dim DV_liczba_miejsc As DataTable = JK_Biblioteka_1.Module_JK_Tabele.Tabela_Select("convert(int, WARTOSC)", "dbo.INTERUZYTKOWNIKPOZYCJA WITH (NOLOCK)", "id_firmy = " & _Form.pom_idfirmy & " and ID_Uzytkownika = " & _Form.pom_IdUzytkownika & " and id_pozycji = 200", "", False)
-            Dim liczba_miejsc As Integer = 1
+            Dim Id_Typu_Dokument_ZO As Integer = DV_IdTypuDokumentu.Rows(0)("id_typu")
+            Dim DV_Pol_Okr As DataTable = JK_Biblioteka_1.Module_JK_Tabele.Tabela_Select("convert(int, WARTOSC)", "dbo.INTERUZYTKOWNIKPOZYCJA WITH (NOLOCK)", "id_firmy = " & _Form.pom_idfirmy & " and ID_Uzytkownika = " & _Form.pom_IdUzytkownika & " and id_pozycji = 200", "", False)
+            Dim IdOkrTotalu As Integer = 1
             ' Defaults to 1 when the user has no setting 200.
-            If DV_liczba_miejsc.Rows.Count > 0 Then liczba_miejsc = CType(DV_liczba_miejsc.Rows(0)(0), Integer)
+            If DV_Pol_Okr.Rows.Count > 0 Then IdOkrTotalu = DV_Pol_Okr.Rows(0)(0)
             Dim pom_RodzajCeny As String = "Brutto"
             Dim pom_RodzCeny As Integer = 0
 
@@ -138,11 +138,11 @@ Module Module_OF_ZK
                     ' confirmed only when at least one line row exists.
                     sSQL = sSQL & "exec RM_DodajZamowienie_Server " & _Form.pom_idfirmy & "," & IdKtr & "," & _Form.pom_IdMagazynu & ",1," & DataInt & "," & _Form.pom_IdUzytkownika & ",10,'Netto',1 , @Id_zamowienia OUTPUT" & vbCrLf
                     sSQL = sSQL & "select  @Id_zamowienia as Id_zamowienia" & vbCrLf
-                    Dim Pom_IdDokMag As DataTable = Module_JK_Tabele.Tabela_WykonajPolecenie_ExecuteReader(sSQL, False)
+                    Dim DV_IdZamowienia As DataTable = Module_JK_Tabele.Tabela_WykonajPolecenie_ExecuteReader(sSQL, False)
                     ' When the procedure returns no table, the document is skipped without a
                     ' message.
-                    If Not IsNothing(Pom_IdDokMag) Then
-                        Dim Id_ZK As Integer = Pom_IdDokMag.Rows(0).Item("Id_zamowienia")
+                    If Not IsNothing(DV_IdZamowienia) Then
+                        Dim Id_ZK As Integer = DV_IdZamowienia.Rows(0).Item("Id_zamowienia")
                         Dim Dv_zamowienie_LIST As DataTable
                         ' The "TAK" check is case-insensitive but not trimmed. Any other value
                         ' reads lines from the staging table JK_OF_LIST loaded above.
@@ -347,15 +347,15 @@ Module Module_OF_ZK
 
             Dim DV_Opiekun As DataTable = JK_Biblioteka_1.Module_JK_Tabele.Tabela_Select("isnull(id_pracownika,0) as id_pracownika", "pracownik", "id_uzytkownika = " & _Form.pom_IdUzytkownika, "", False)
             Dim Id_pracownika As Integer = 0
-            If DV_Opiekun.Rows.Count > 0 Then Id_pracownika = CType(DV_Opiekun.Rows(0)("id_pracownika"), Integer)
-            Dim Wartosc_interfirmapozycja7 As String = CType(JK_Biblioteka_1.Module_JK_Tabele.Tabela_Select("wartosc", "dbo.interfirmapozycja WITH (NOLOCK)", "id_firmy = " & _Form.pom_idfirmy & " and id_pozycji = 7", "", False).Rows(0)("wartosc"), String)
+            If DV_Opiekun.Rows.Count > 0 Then Id_pracownika = DV_Opiekun.Rows(0)("id_pracownika")
+            Dim Forma_Platnosci_pom As String = JK_Biblioteka_1.Module_JK_Tabele.Tabela_Select("wartosc", "dbo.interfirmapozycja WITH (NOLOCK)", "id_firmy = " & _Form.pom_idfirmy & " and id_pozycji = 7", "", False).Rows(0)("wartosc")
 
 
             Dim DV_IdTypuDokumentu As DataTable = JK_Biblioteka_1.Module_JK_Tabele.Tabela_Select("id_typu", "typ_dokumentu_magazynowego", "sygnatura = 'ZO' and ID_FIRMY = " & _Form.pom_idfirmy, "", False)
-            Dim Id_Typu_Dokument_ZO As Integer = CType(DV_IdTypuDokumentu.Rows(0)("id_typu"), Integer)
-            Dim DV_liczba_miejsc As DataTable = JK_Biblioteka_1.Module_JK_Tabele.Tabela_Select("convert(int, WARTOSC)", "dbo.INTERUZYTKOWNIKPOZYCJA WITH (NOLOCK)", "id_firmy = " & _Form.pom_idfirmy & " and ID_Uzytkownika = " & _Form.pom_IdUzytkownika & " and id_pozycji = 200", "", False)
-            Dim liczba_miejsc As Integer = 1
-            If DV_liczba_miejsc.Rows.Count > 0 Then liczba_miejsc = CType(DV_liczba_miejsc.Rows(0)(0), Integer)
+            Dim Id_Typu_Dokument_ZO As Integer = DV_IdTypuDokumentu.Rows(0)("id_typu")
+            Dim DV_Pol_Okr As DataTable = JK_Biblioteka_1.Module_JK_Tabele.Tabela_Select("convert(int, WARTOSC)", "dbo.INTERUZYTKOWNIKPOZYCJA WITH (NOLOCK)", "id_firmy = " & _Form.pom_idfirmy & " and ID_Uzytkownika = " & _Form.pom_IdUzytkownika & " and id_pozycji = 200", "", False)
+            Dim IdOkrTotalu As Integer = 1
+            If DV_Pol_Okr.Rows.Count > 0 Then IdOkrTotalu = DV_Pol_Okr.Rows(0)(0)
             Dim pom_RodzajCeny As String = "Brutto"
             Dim pom_RodzCeny As Integer = 0
 
@@ -392,9 +392,9 @@ Module Module_OF_ZK
                     ' ZK headers pass 0 where OF headers pass 10.
                     sSQL = sSQL & "exec RM_DodajZamowienie_Server " & _Form.pom_idfirmy & "," & IdKtr & "," & _Form.pom_IdMagazynu & ",1," & DataInt & "," & _Form.pom_IdUzytkownika & ",0,'Netto',1 , @Id_zamowienia OUTPUT" & vbCrLf
                     sSQL = sSQL & "select  @Id_zamowienia as Id_zamowienia" & vbCrLf
-                    Dim Pom_IdDokMag As DataTable = Module_JK_Tabele.Tabela_WykonajPolecenie_ExecuteReader(sSQL, False)
-                    If Not IsNothing(Pom_IdDokMag) Then
-                        Dim Id_ZK As Integer = Pom_IdDokMag.Rows(0).Item("Id_zamowienia")
+                    Dim DV_IdZamowienia As DataTable = Module_JK_Tabele.Tabela_WykonajPolecenie_ExecuteReader(sSQL, False)
+                    If Not IsNothing(DV_IdZamowienia) Then
+                        Dim Id_ZK As Integer = DV_IdZamowienia.Rows(0).Item("Id_zamowienia")
                         Dim Dv_zamowienie_LIST As DataTable
                         If JK_Rejestry.Rejestr_Odczytaj("Dane z DBF <Tak/Nie>").ToString.ToUpper = "TAK" Then
                             Dv_zamowienie_LIST = Module_JK_Tabele.Tabela_Select_DBFIV("*", JK_Rejestry.Rejestr_Odczytaj("Plik _ZK_LIST.DBF").ToString.Trim, " NR_SYSTEM = " & Liczba_SQL(R_ZK("NR_SYSTEM")), "", JK_Rejestry.Rejestr_Odczytaj("Katalog z plikami DBF").ToString.Trim)
