@@ -15,13 +15,13 @@ Module Module_Rozl_Odb
     ''' text like "1.234,50" throws, and the row is reported by the caller.
     ''' </summary>
     Private Function Kwota_Sql(ByVal oKwota As Object) As String
-        Dim dKwota As Decimal = Decimal.Parse(Replace(CStr(oKwota), ",", "."), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture)
+        Dim dKwota As Decimal = Decimal.Parse(Replace(oKwota, ",", "."), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture)
         Return dKwota.ToString(Globalization.CultureInfo.InvariantCulture)
     End Function
 
     Sub Importuj_RozlOdbSQL(ByVal _Form As Form1)
         Dim sSQL As String = ""
-        Dim dtSort As DataTable
+        Dim dtZaplaty As DataTable
         ' Zero lets the OPENROWSET load run without a time limit.
         Tabela_WykonajPolecenie_Baza_Command.CommandTimeout = 0
 
@@ -45,11 +45,11 @@ Module Module_Rozl_Odb
         sSQL = sSQL & "SELECT * into JK_ZAPL_ODB FROM OPENROWSET('MSDASQL','Driver={Microsoft dBASE Driver (*.dbf)};DBQ=" & JK_Rejestry.Rejestr_Odczytaj("Katalog z plikami DBF").ToString.Trim & "','SELECT * FROM " & JK_Rejestry.Rejestr_Odczytaj("Plik _ZAPL_ODB.DBF").ToString.Trim & " order by " & JK_Rejestry.Rejestr_Odczytaj("Sortowanie").ToString.Trim & " ASC');" & vbCrLf
         Tabela_WykonajPolecenie(sSQL, False)
 
-        dtSort = Tabela_Select("*", "JK_ZAPL_ODB", "", "", False)
+        dtZaplaty = Tabela_Select("*", "JK_ZAPL_ODB", "", "", False)
 
         ' With no rows nothing is imported and the loading message stays.
-        If dtSort.Rows.Count > 0 Then
-            Dim iIleRekordow As Integer = dtSort.Rows.Count
+        If dtZaplaty.Rows.Count > 0 Then
+            Dim iIleRekordow As Integer = dtZaplaty.Rows.Count
             Dim iRecCounter As Integer = 0
 
 
@@ -65,17 +65,17 @@ Module Module_Rozl_Odb
                 iIdPracownika = dtPrac.Rows(0).Item("id_pracownika")
             End If
             ' Throws when the company has no position 7 row, before any document is created.
-            Dim sCV As String = Tabela_Select("wartosc", "dbo.interfirmapozycja WITH (NOLOCK)", "id_firmy = " & _Form.pom_idfirmy & " and id_pozycji = 7", "", False).Rows(0).Item("wartosc")
+            Dim sFormaPlatnosci As String = Tabela_Select("wartosc", "dbo.interfirmapozycja WITH (NOLOCK)", "id_firmy = " & _Form.pom_idfirmy & " and id_pozycji = 7", "", False).Rows(0).Item("wartosc")
 
             ' Defaults to 1 without a user position 200 setting.
-            Dim dtDomyslny As DataTable = Tabela_Select("convert(int, WARTOSC)", "dbo.INTERUZYTKOWNIKPOZYCJA WITH (NOLOCK)", "id_firmy = " & _Form.pom_idfirmy & " and ID_Uzytkownika = " & _Form.pom_IdUzytkownika & " and id_pozycji = 200", "", False)
-            Dim iDomyslny As Integer = 1
-            If dtDomyslny.Rows.Count > 0 Then
-                iDomyslny = dtDomyslny.Rows(0).Item(0)
+            Dim dtOkrTotalu As DataTable = Tabela_Select("convert(int, WARTOSC)", "dbo.INTERUZYTKOWNIKPOZYCJA WITH (NOLOCK)", "id_firmy = " & _Form.pom_idfirmy & " and ID_Uzytkownika = " & _Form.pom_IdUzytkownika & " and id_pozycji = 200", "", False)
+            Dim iIdOkrTotalu As Integer = 1
+            If dtOkrTotalu.Rows.Count > 0 Then
+                iIdOkrTotalu = dtOkrTotalu.Rows(0).Item(0)
             End If
             Dim lp As Integer = 0
 
-            For Each rowDok As DataRow In dtSort.Rows
+            For Each rowDok As DataRow In dtZaplaty.Rows
 
                 iRecCounter = iRecCounter + 1
 
@@ -132,7 +132,7 @@ Module Module_Rozl_Odb
                         ' zatwierdzenie dokumentu finansowego
 
                         sSQLdok = sSQLdok & "EXEC JL_PobierzFormatNumeracji_Server 1,3,1,0,@num_format OUTPUT,@okresnumeracji OUTPUT,@num_auto OUTPUT,@num_niezalezny OUTPUT" & vbCrLf
-                        sSQLdok = sSQLdok & "EXEC AP_ZatwierdzDokFin @num_auto,@num_niezalezny,@id_dok_fin,1," & Data_Jul_Zap & "," & iKNT & ",'k'," & sKwota & "," & _Form.pom_idfirmy & "," & iDomyslny & ",@okresnumeracji,@num_format,'','','','" & Replace(JK_Null(rowDok("OPIS"), ""), "'", "''") & "'," & iIdPracownika & ",'" & Brak_KNT_Uwagi & "',''," & sKwota & ",1,'',0" & vbCrLf
+                        sSQLdok = sSQLdok & "EXEC AP_ZatwierdzDokFin @num_auto,@num_niezalezny,@id_dok_fin,1," & Data_Jul_Zap & "," & iKNT & ",'k'," & sKwota & "," & _Form.pom_idfirmy & "," & iIdOkrTotalu & ",@okresnumeracji,@num_format,'','','','" & Replace(JK_Null(rowDok("OPIS"), ""), "'", "''") & "'," & iIdPracownika & ",'" & Brak_KNT_Uwagi & "',''," & sKwota & ",1,'',0" & vbCrLf
 
                         ' Reset so remarks are not reused for the next row.
                         Brak_KNT_Uwagi = ""

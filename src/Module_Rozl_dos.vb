@@ -17,13 +17,13 @@ Module Module_Rozl_dos
     ''' that row.
     ''' </summary>
     Private Function Kwota_Sql(ByVal oKwota As Object) As String
-        Dim dKwota As Decimal = Decimal.Parse(Replace(CStr(oKwota), ",", "."), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture)
+        Dim dKwota As Decimal = Decimal.Parse(Replace(oKwota, ",", "."), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture)
         Return dKwota.ToString(Globalization.CultureInfo.InvariantCulture)
     End Function
 
     Sub Importuj_RozlDosSQL(ByVal _Form As Form1)
         Dim sSQL As String = ""
-        Dim dtSort As DataTable
+        Dim dtZaplaty As DataTable
         ' Zero removes the time limit, as the OPENROWSET copy of a large file can run long.
         Tabela_WykonajPolecenie_Baza_Command.CommandTimeout = 0
 
@@ -47,11 +47,11 @@ Module Module_Rozl_dos
         sSQL = sSQL & "SELECT * into JK_ZAPL_DOS FROM OPENROWSET('MSDASQL','Driver={Microsoft dBASE Driver (*.dbf)};DBQ=" & JK_Rejestry.Rejestr_Odczytaj("Katalog z plikami DBF").ToString.Trim & "','SELECT * FROM " & JK_Rejestry.Rejestr_Odczytaj("Plik _ZAPL_DOS.DBF").ToString.Trim & " order by " & JK_Rejestry.Rejestr_Odczytaj("Sortowanie").ToString.Trim & " ASC');" & vbCrLf
         Tabela_WykonajPolecenie(sSQL, False)
 
-        dtSort = Tabela_Select("*", "JK_ZAPL_DOS", "", "", False)
+        dtZaplaty = Tabela_Select("*", "JK_ZAPL_DOS", "", "", False)
 
         ' An empty file creates nothing and leaves the loading message in the status bar.
-        If dtSort.Rows.Count > 0 Then
-            Dim iIleRekordow As Integer = dtSort.Rows.Count
+        If dtZaplaty.Rows.Count > 0 Then
+            Dim iIleRekordow As Integer = dtZaplaty.Rows.Count
             Dim iRecCounter As Integer = 0
 
 
@@ -68,18 +68,18 @@ Module Module_Rozl_dos
             End If
             ' Needs a position 7 row for the company, or an exception is thrown before any
             ' document is made.
-            Dim sCV As String = Tabela_Select("wartosc", "dbo.interfirmapozycja WITH (NOLOCK)", "id_firmy = " & _Form.pom_idfirmy & " and id_pozycji = 7", "", False).Rows(0).Item("wartosc")
+            Dim sFormaPlatnosci As String = Tabela_Select("wartosc", "dbo.interfirmapozycja WITH (NOLOCK)", "id_firmy = " & _Form.pom_idfirmy & " and id_pozycji = 7", "", False).Rows(0).Item("wartosc")
 
             ' Falls back to 1 when the user has no position 200 setting.
-            Dim dtDomyslny As DataTable = Tabela_Select("convert(int, WARTOSC)", "dbo.INTERUZYTKOWNIKPOZYCJA WITH (NOLOCK)", "id_firmy = " & _Form.pom_idfirmy & " and ID_Uzytkownika = " & _Form.pom_IdUzytkownika & " and id_pozycji = 200", "", False)
-            Dim iDomyslny As Integer = 1
-            If dtDomyslny.Rows.Count > 0 Then
-                iDomyslny = dtDomyslny.Rows(0).Item(0)
+            Dim dtOkrTotalu As DataTable = Tabela_Select("convert(int, WARTOSC)", "dbo.INTERUZYTKOWNIKPOZYCJA WITH (NOLOCK)", "id_firmy = " & _Form.pom_idfirmy & " and ID_Uzytkownika = " & _Form.pom_IdUzytkownika & " and id_pozycji = 200", "", False)
+            Dim iIdOkrTotalu As Integer = 1
+            If dtOkrTotalu.Rows.Count > 0 Then
+                iIdOkrTotalu = dtOkrTotalu.Rows(0).Item(0)
             End If
 
             Dim lp As Integer = 0
 
-            For Each rowDok As DataRow In dtSort.Rows
+            For Each rowDok As DataRow In dtZaplaty.Rows
 
                 iRecCounter = iRecCounter + 1
 
@@ -137,7 +137,7 @@ Module Module_Rozl_dos
                         ' zatwierdzenie dokumentu finansowego
 
                         sSQLdok = sSQLdok & "EXEC JL_PobierzFormatNumeracji_Server 1,3,2,0,@num_format OUTPUT,@okresnumeracji OUTPUT,@num_auto OUTPUT,@num_niezalezny OUTPUT" & vbCrLf
-                        sSQLdok = sSQLdok & "EXEC AP_ZatwierdzDokFin @num_auto,@num_niezalezny,@id_dok_fin,2," & Data_Jul_Zap & "," & iKNT & ",'k'," & sKwota & "," & _Form.pom_idfirmy & "," & iDomyslny & ",@okresnumeracji,@num_format,'','','','" & Replace(JK_Null(rowDok("OPIS"), ""), "'", "''") & "'," & iIdPracownika & ",'" & Brak_KNT_Uwagi & "',''," & sKwota & ",1,'',0" & vbCrLf
+                        sSQLdok = sSQLdok & "EXEC AP_ZatwierdzDokFin @num_auto,@num_niezalezny,@id_dok_fin,2," & Data_Jul_Zap & "," & iKNT & ",'k'," & sKwota & "," & _Form.pom_idfirmy & "," & iIdOkrTotalu & ",@okresnumeracji,@num_format,'','','','" & Replace(JK_Null(rowDok("OPIS"), ""), "'", "''") & "'," & iIdPracownika & ",'" & Brak_KNT_Uwagi & "',''," & sKwota & ",1,'',0" & vbCrLf
 
                         ' Cleared so remarks never reach the next row.
                         Brak_KNT_Uwagi = ""
