@@ -28,38 +28,38 @@ Public Module ModuleTowary
         Tabela = Module_JK_Tabele.Tabela_Select("*", "JK_INDEKSY", "", "", False)
         If Tabela.Rows.Count > 0 Then
 
-            Dim i As Integer = Tabela.Rows.Count
-            Dim x As Integer = 0
+            Dim Ile_Towarow As Integer = Tabela.Rows.Count
+            Dim Licznik As Integer = 0
 
-            _Form.TSL_Status.Text = "Import towarów (0 z " & i & ")..."
+            _Form.TSL_Status.Text = "Import towarów (0 z " & Ile_Towarow & ")..."
             _Form.TSL_Status.Visible = True
             _Form.TS_Lewy.Refresh()
 
-            Dim Pola_Outside As String = ""
+            Dim Wartosci_Pol As String = ""
             Dim Max_ID_Towaru, ID_Kategorii As Integer, Indeks_Producenta, Nazwa_Towaru, Grupa_Towarow As String
             Dim Kurs_Dnia_Przed, Data_Kursu_Liczbowa As Double, Data_Kursu As DateTime
-            Dim SearchString As String = "ID_ARTYKULU, ID_MAGAZYNU, ID_KATEGORII, ID_CENY_DOM, ID_JEDNOSTKI, VAT_ZAKUPU, VAT_SPRZEDAZY, NAZWA,NAZWA2,       NAZWA_ORYG, INDEKS_KATALOGOWY, INDEKS_HANDLOWY, RODZAJ, CENA_ZAKUPU_BRUTTO, CENA_ZAKUPU_NETTO, SEMAFOR, SWWKU, WAGA, uwagi"
-            Dim SearchString_Ceny As String
+            Dim Pola_Artykulu As String = "ID_ARTYKULU, ID_MAGAZYNU, ID_KATEGORII, ID_CENY_DOM, ID_JEDNOSTKI, VAT_ZAKUPU, VAT_SPRZEDAZY, NAZWA,NAZWA2,       NAZWA_ORYG, INDEKS_KATALOGOWY, INDEKS_HANDLOWY, RODZAJ, CENA_ZAKUPU_BRUTTO, CENA_ZAKUPU_NETTO, SEMAFOR, SWWKU, WAGA, uwagi"
+            Dim Pola_Ceny As String
 
             For Each dr As DataRow In Tabela.Rows
-                x += 1
+                Licznik += 1
                 If _Form.demo Then
-                    If x > 50 Then
+                    If Licznik > 50 Then
                         Module_JK_Update.JK_Czy_Demo()
-                        _Form.TSL_Status.Text = "Zakończono import towarów (" & x & ")"
+                        _Form.TSL_Status.Text = "Zakończono import towarów (" & Licznik & ")"
                         _Form.TS_Lewy.Refresh()
                         Exit For
                     End If
                 End If
 
-                _Form.TSL_Status.Text = "Import towarów (" & x & " z " & i & ")..."
+                _Form.TSL_Status.Text = "Import towarów (" & Licznik & " z " & Ile_Towarow & ")..."
                 _Form.TS_Lewy.Refresh()
 
-                Max_ID_Towaru = CInt(JK_Null(Module_JK_Tabele.Tabela_Select("max(id_artykulu) as max_ID", "ARTYKUL", "", "", False).Rows(0)("max_ID"), 0))
-                Indeks_Producenta = Replace(Replace(CStr(JK_Null(dr("INDEKS"), "")), "'", "''"), ",", ".")
-                Nazwa_Towaru = Replace(CStr(JK_Null(dr("NAZWA"), "")), ",", ".")
+                Max_ID_Towaru = JK_Null(Module_JK_Tabele.Tabela_Select("max(id_artykulu) as max_ID", "ARTYKUL", "", "", False).Rows(0)("max_ID"), 0)
+                Indeks_Producenta = Replace(Replace(JK_Null(dr("INDEKS"), ""), "'", "''"), ",", ".")
+                Nazwa_Towaru = Replace(JK_Null(dr("NAZWA"), ""), ",", ".")
                 ID_Kategorii = 1
-                Grupa_Towarow = Replace(Replace(CStr(JK_Null(dr("GRUPA_KS"), "")), "'", "''"), ",", ".")
+                Grupa_Towarow = Replace(Replace(JK_Null(dr("GRUPA_KS"), ""), "'", "''"), ",", ".")
 
                 Select Case Grupa_Towarow
                     Case "OGÓLNA"
@@ -294,30 +294,30 @@ Public Module ModuleTowary
                         ID_Kategorii = 115
                 End Select
 
-                Pola_Outside = (Max_ID_Towaru + 1) & ",1," & ID_Kategorii & ",2,1,'" & Replace(CStr(JK_Null(dr("VAT"), "")), "'", "''") & "','" & Replace(CStr(JK_Null(dr("VAT"), "")), "'", "''") & "',N'" & Replace(Mid(Nazwa_Towaru, 1, 40), "'", "''") & "',N'" & Replace(Mid(Nazwa_Towaru, 41, 40), "'", "''") & "',N'" & Replace(Nazwa_Towaru, "'", "''") & "',N'" & Indeks_Producenta.Trim & "','HAN" & Format(Max_ID_Towaru + 1, "00000000") & "','Towar',0.0000,0.0000, Null,'" & Replace(CStr(JK_Null(dr("sww"), "")), "'", "''") & "'," & Replace(CStr(CDbl(JK_Null(dr("waga"), 0))), ",", ".") & ",N'" & Replace(CStr(JK_Null(dr("Uwagi"), "")), "'", "''") & "'"
+                Wartosci_Pol = (Max_ID_Towaru + 1) & ",1," & ID_Kategorii & ",2,1,'" & Replace(JK_Null(dr("VAT"), ""), "'", "''") & "','" & Replace(JK_Null(dr("VAT"), ""), "'", "''") & "',N'" & Replace(Mid(Nazwa_Towaru, 1, 40), "'", "''") & "',N'" & Replace(Mid(Nazwa_Towaru, 41, 40), "'", "''") & "',N'" & Replace(Nazwa_Towaru, "'", "''") & "',N'" & Indeks_Producenta.Trim & "','HAN" & Format(Max_ID_Towaru + 1, "00000000") & "','Towar',0.0000,0.0000, Null,'" & Replace(JK_Null(dr("sww"), ""), "'", "''") & "'," & Replace(CDbl(JK_Null(dr("waga"), 0)), ",", ".") & ",N'" & Replace(JK_Null(dr("Uwagi"), ""), "'", "''") & "'"
 
-                _Form.Tab_Wyk_Pol_Mes("insert into ARTYKUL (" & SearchString & ") values (" & Pola_Outside & ")", Max_ID_Towaru + 1, "0")
+                _Form.Tab_Wyk_Pol_Mes("insert into ARTYKUL (" & Pola_Artykulu & ") values (" & Wartosci_Pol & ")", Max_ID_Towaru + 1, "0")
 
-                SearchString_Ceny = "ID_ARTYKULU, ID_CENY, SYM_WAL, PRZELICZNIK_WAL, OBL_WG_CEN_ZAK, CENA_NETTO, CENA_BRUTTO, UWAGI, AKT_CEN_PRZY_DOSTAWIE"
+                Pola_Ceny = "ID_ARTYKULU, ID_CENY, SYM_WAL, PRZELICZNIK_WAL, OBL_WG_CEN_ZAK, CENA_NETTO, CENA_BRUTTO, UWAGI, AKT_CEN_PRZY_DOSTAWIE"
                 Data_Kursu = Now.AddDays(-2)
                 Data_Kursu_Liczbowa = Data_Kursu.ToOADate + 36163
                 Kurs_Dnia_Przed = Module1.Oddaj_Kurs(JK_Null(dr("SYM_WAL"), ""), Data_Kursu_Liczbowa)
 
-                Pola_Outside = (Max_ID_Towaru + 1) & ",1,'',1,0,0,0,'',1"
+                Wartosci_Pol = (Max_ID_Towaru + 1) & ",1,'',1,0,0,0,'',1"
 
-                _Form.Tab_Wyk_Pol_Mes("insert into CENA_ARTYKULU (" & SearchString_Ceny & ") values (" & Pola_Outside & ")", Max_ID_Towaru + 1, "0")
+                _Form.Tab_Wyk_Pol_Mes("insert into CENA_ARTYKULU (" & Pola_Ceny & ") values (" & Wartosci_Pol & ")", Max_ID_Towaru + 1, "0")
 
-                Pola_Outside = (Max_ID_Towaru + 1) & ",2,'" & Replace(CStr(JK_Null(dr("SYM_WAL"), "")), "'", "''") & "'," & Replace(Kurs_Dnia_Przed, ",", ".") & ",0," & Replace(CStr(CDbl(JK_Null(dr("CENA_NETTO"), 0))), ",", ".") & "," & Replace(CStr(CDbl(JK_Null(dr("CENA_BRUT"), 0))), ",", ".") & ",'',1"
+                Wartosci_Pol = (Max_ID_Towaru + 1) & ",2,'" & Replace(JK_Null(dr("SYM_WAL"), ""), "'", "''") & "'," & Replace(Kurs_Dnia_Przed, ",", ".") & ",0," & Replace(CDbl(JK_Null(dr("CENA_NETTO"), 0)), ",", ".") & "," & Replace(CDbl(JK_Null(dr("CENA_BRUT"), 0)), ",", ".") & ",'',1"
 
-                _Form.Tab_Wyk_Pol_Mes("insert into CENA_ARTYKULU (" & SearchString_Ceny & ") values (" & Pola_Outside & ")", Max_ID_Towaru + 1, "0")
+                _Form.Tab_Wyk_Pol_Mes("insert into CENA_ARTYKULU (" & Pola_Ceny & ") values (" & Wartosci_Pol & ")", Max_ID_Towaru + 1, "0")
 
-                Pola_Outside = (Max_ID_Towaru + 1) & ",3,'',1,0,0,0,'',1"
+                Wartosci_Pol = (Max_ID_Towaru + 1) & ",3,'',1,0,0,0,'',1"
 
-                _Form.Tab_Wyk_Pol_Mes("insert into CENA_ARTYKULU (" & SearchString_Ceny & ") values (" & Pola_Outside & ")", Max_ID_Towaru + 1, "0")
+                _Form.Tab_Wyk_Pol_Mes("insert into CENA_ARTYKULU (" & Pola_Ceny & ") values (" & Wartosci_Pol & ")", Max_ID_Towaru + 1, "0")
 
-                _Form.Odswiez_Licznik("Import towarów", x, i)
+                _Form.Odswiez_Licznik("Import towarów", Licznik, Ile_Towarow)
             Next
-            _Form.TSL_Status.Text = "Zakończono import towarów (" & x & ")"
+            _Form.TSL_Status.Text = "Zakończono import towarów (" & Licznik & ")"
             _Form.TS_Lewy.Refresh()
         End If
     End Sub
