@@ -223,7 +223,7 @@ Public Class Form1
             TS_Lewy.Refresh()
 
             Dim pom_Nazwa, pom_Nazwa_1, pom_NR_IDENT, pom_UWAGI, pom_Adres_1, pom_Adres_kod, pom_Adres_2, pom_kraj As String
-            Dim ile_banki As Integer
+            Dim id_banku As Integer
             Dim TB_MAX_ID As DataTable
 
             Dim pola_ins As String = "ID_KONTRAHENTA, ID_GRUPY, ID_FIRMY, ID_KLASYFIKACJI, NAZWA, SYM_KRAJU, ID_PLATNIKA, NAZWA_PELNA, ODBIORCA, DOSTAWCA, NIP, PLATNIK_VAT, LIMIT_KUPIECKI, FORMA_PLATNOSCI, TERMIN_NALEZNOSCI, TERMIN_ZOBOWIAZAN, PRIORYTET, UWAGI, " & _
@@ -282,14 +282,14 @@ Public Class Form1
                 inne(max_ID + 1, JK_Null(DataRow_ITEM("HANDLOWIEC"), ""), Replace(JK_Null(DataRow_ITEM("KONTO"), ""), "'", " ").Trim, JK_Null(DataRow_ITEM("GRUPA"), ""), JK_Null(DataRow_ITEM("KRAJ_ZAGR"), ""), JK_Null(DataRow_ITEM("termin"), 0))
                 limit_kupiecki(max_ID + 1, JK_Null(DataRow_ITEM("KREDYT"), 0))
 
-                ile_banki = 1
+                id_banku = 1
                 Dim Tabela_banki As DataTable = Tabela_Select("ID_BANKU", "BANKI", "(NUMER_BANKU = '" & Replace(Mid(JK_Null(DataRow_ITEM("KONTO_BANK"), ""), 3, 8), "'", "''") & "')", "", False)
                 If Tabela_banki.Rows.Count > 0 Then
 
                     pola_ins = "ID_KONTRAHENTA, NUMER_RACHUNKU, SYM_WALUTY, ID_BANKU, LK, AKTYWNY, NAZWA"
-                    ile_banki = Tabela_banki.Rows(0)("ID_BANKU")
+                    id_banku = Tabela_banki.Rows(0)("ID_BANKU")
                     pom_zapytanie = (max_ID + 1) & ",'" & _
-                   Replace(Mid(JK_Null(DataRow_ITEM("KONTO_BANK"), ""), 3), "'", "''") & "','PLN'," & ile_banki & ",'" & _
+                   Replace(Mid(JK_Null(DataRow_ITEM("KONTO_BANK"), ""), 3), "'", "''") & "','PLN'," & id_banku & ",'" & _
                    Replace(Mid(JK_Null(DataRow_ITEM("KONTO_BANK"), ""), 1, 2), "'", "''") & "',1,'" & _
                    Replace(Mid(JK_Null(DataRow_ITEM("KONTO_BANK"), ""), 3, 8), "'", "''") & "-" & Replace(Mid(JK_Null(DataRow_ITEM("KONTO_BANK"), ""), 11), "'", "''") & "'"
 
@@ -324,7 +324,7 @@ Public Class Form1
             TSL_Status.Visible = True
             TS_Lewy.Refresh()
             Dim pom_Nazwa, pom_Nazwa_1, pom_NR_IDENT, pom_UWAGI, pom_Adres_1, pom_Adres_kod, pom_Adres_2, pom_kraj As String
-            Dim ile_banki As Integer
+            Dim id_banku As Integer
             Dim TB_MAX_ID As DataTable
 
             Dim pola_ins As String = "ID_KONTRAHENTA, ID_GRUPY, ID_FIRMY, ID_KLASYFIKACJI, NAZWA, SYM_KRAJU, ID_PLATNIKA, NAZWA_PELNA, ODBIORCA, DOSTAWCA, NIP, PLATNIK_VAT, LIMIT_KUPIECKI, FORMA_PLATNOSCI, TERMIN_NALEZNOSCI, TERMIN_ZOBOWIAZAN, PRIORYTET, UWAGI, " & _
@@ -383,14 +383,14 @@ Public Class Form1
                 inne(max_ID + 1, JK_Null(DataRow_ITEM("HANDLOWIEC"), ""), Replace(JK_Null(DataRow_ITEM("KONTO"), ""), "'", " ").Trim, JK_Null(DataRow_ITEM("GRUPA"), ""), JK_Null(DataRow_ITEM("KRAJ_ZAGR"), ""), JK_Null(DataRow_ITEM("termin"), 0))
                 limit_kupiecki(max_ID + 1, JK_Null(DataRow_ITEM("KREDYT"), 0))
 
-                ile_banki = 1
+                id_banku = 1
                 Dim Tabela_banki As DataTable = Tabela_Select("ID_BANKU", "BANKI", "(NUMER_BANKU = '" & Replace(Mid(JK_Null(DataRow_ITEM("KONTO_BANK"), ""), 3, 8), "'", "''") & "')", "", False)
                 If Tabela_banki.Rows.Count > 0 Then
 
                     pola_ins = "ID_KONTRAHENTA, NUMER_RACHUNKU, SYM_WALUTY, ID_BANKU, LK, AKTYWNY, NAZWA"
-                    ile_banki = Tabela_banki.Rows(0)("ID_BANKU")
+                    id_banku = Tabela_banki.Rows(0)("ID_BANKU")
                     pom_zapytanie = (max_ID + 1) & ",'" & _
-                   Replace(Mid(JK_Null(DataRow_ITEM("KONTO_BANK"), ""), 3), "'", "''") & "','PLN'," & ile_banki & ",'" & _
+                   Replace(Mid(JK_Null(DataRow_ITEM("KONTO_BANK"), ""), 3), "'", "''") & "','PLN'," & id_banku & ",'" & _
                    Replace(Mid(JK_Null(DataRow_ITEM("KONTO_BANK"), ""), 1, 2), "'", "''") & "',1,'" & _
                    Replace(Mid(JK_Null(DataRow_ITEM("KONTO_BANK"), ""), 3, 8), "'", "''") & "-" & Replace(Mid(JK_Null(DataRow_ITEM("KONTO_BANK"), ""), 11), "'", "''") & "'"
 
@@ -424,7 +424,7 @@ Public Class Form1
             TS_Lewy.Refresh()
 
             Dim pom_Nazwa, pom_Nazwa_1, pom_NR_IDENT, pom_UWAGI, pom_Adres_1, pom_Adres_kod, pom_Adres_2, pom_kraj As String
-            Dim ile_banki As Integer
+            Dim id_banku As Integer
             Dim TB_MAX_ID As DataTable
 
             Dim pom_zapytanie As String = ""
@@ -483,14 +483,14 @@ Public Class Form1
                 inne(max_ID + 1, JK_Null(DataRow_ITEM("HANDLOWIEC"), ""), Replace(JK_Null(DataRow_ITEM("KONTO"), ""), "'", " ").Trim, JK_Null(DataRow_ITEM("GRUPA"), ""), JK_Null(DataRow_ITEM("KRAJ_ZAGR"), ""), JK_Null(DataRow_ITEM("termin"), 0))
                 limit_kupiecki(max_ID + 1, JK_Null(DataRow_ITEM("KREDYT"), 0))
 
-                ile_banki = 1
+                id_banku = 1
                 Dim Tabela_banki As DataTable = Tabela_Select("ID_BANKU", "BANKI", "(NUMER_BANKU = '" & Replace(Mid(JK_Null(DataRow_ITEM("KONTO_BANK"), ""), 3, 8), "'", "''") & "')", "", False)
                 If Tabela_banki.Rows.Count > 0 Then
 
                     pola_ins = "ID_KONTRAHENTA, NUMER_RACHUNKU, SYM_WALUTY, ID_BANKU, LK, AKTYWNY, NAZWA"
-                    ile_banki = Tabela_banki.Rows(0)("ID_BANKU")
+                    id_banku = Tabela_banki.Rows(0)("ID_BANKU")
                     pom_zapytanie = (max_ID + 1) & ",'" & _
-                   Replace(Mid(JK_Null(DataRow_ITEM("KONTO_BANK"), ""), 3), "'", "''") & "','PLN'," & ile_banki & ",'" & _
+                   Replace(Mid(JK_Null(DataRow_ITEM("KONTO_BANK"), ""), 3), "'", "''") & "','PLN'," & id_banku & ",'" & _
                    Replace(Mid(JK_Null(DataRow_ITEM("KONTO_BANK"), ""), 1, 2), "'", "''") & "',1,'" & _
                    Replace(Mid(JK_Null(DataRow_ITEM("KONTO_BANK"), ""), 3, 8), "'", "''") & "-" & Replace(Mid(JK_Null(DataRow_ITEM("KONTO_BANK"), ""), 11), "'", "''") & "'"
 
@@ -514,42 +514,42 @@ Public Class Form1
 
     End Sub
     Private Sub inne(_MaxID As Integer, _Handl As String, _Index As String, KLAS As String, KRAJ_ZAGR As String, _termin As Integer)
-        Dim ile As Integer
+        Dim id_klasyfikacji As Integer
         Dim pom_UE As String
 
-        Dim id_user As Integer = Module1.Oddaj_Handlowca(_Handl)
+        Dim id_handlowca As Integer = Module1.Oddaj_Handlowca(_Handl)
 
-        ile = 1
+        id_klasyfikacji = 1
         Select Case KLAS.Trim
-            Case "NIEPRZYPISANY" : ile = 1
-            Case "ADMINISTRA" : ile = 2
-            Case "ALFAREX" : ile = 3
-            Case "ARCHITEKCI" : ile = 4
-            Case "DEVELOPER" : ile = 5
-            Case "EKSPORT UE" : ile = 6
-            Case "GOSP.ROLNE" : ile = 7
-            Case "GRUPA" : ile = 8
-            Case "HANDEL" : ile = 9
-            Case "INSTAL GD" : ile = 10
-            Case "INSTAL TB" : ile = 11
-            Case "INSTALATOR" : ile = 12
-            Case "INSTYTUCJA" : ile = 13
-            Case "KL.INDYWID" : ile = 14
-            Case "KONTRAKTOR" : ile = 15
-            Case "OEM" : ile = 16
-            Case "PEC" : ile = 17
-            Case "PRODUCENT" : ile = 18
-            Case "PROJEKTANT" : ile = 19
-            Case "PRZEMYSŁ" : ile = 20
-            Case "SERWISPALN" : ile = 21
-            Case "SP.MIESZK." : ile = 22
-            Case "UZDAT WODY" : ile = 23
-            Case "WODOCIĄGI" : ile = 24
+            Case "NIEPRZYPISANY" : id_klasyfikacji = 1
+            Case "ADMINISTRA" : id_klasyfikacji = 2
+            Case "ALFAREX" : id_klasyfikacji = 3
+            Case "ARCHITEKCI" : id_klasyfikacji = 4
+            Case "DEVELOPER" : id_klasyfikacji = 5
+            Case "EKSPORT UE" : id_klasyfikacji = 6
+            Case "GOSP.ROLNE" : id_klasyfikacji = 7
+            Case "GRUPA" : id_klasyfikacji = 8
+            Case "HANDEL" : id_klasyfikacji = 9
+            Case "INSTAL GD" : id_klasyfikacji = 10
+            Case "INSTAL TB" : id_klasyfikacji = 11
+            Case "INSTALATOR" : id_klasyfikacji = 12
+            Case "INSTYTUCJA" : id_klasyfikacji = 13
+            Case "KL.INDYWID" : id_klasyfikacji = 14
+            Case "KONTRAKTOR" : id_klasyfikacji = 15
+            Case "OEM" : id_klasyfikacji = 16
+            Case "PEC" : id_klasyfikacji = 17
+            Case "PRODUCENT" : id_klasyfikacji = 18
+            Case "PROJEKTANT" : id_klasyfikacji = 19
+            Case "PRZEMYSŁ" : id_klasyfikacji = 20
+            Case "SERWISPALN" : id_klasyfikacji = 21
+            Case "SP.MIESZK." : id_klasyfikacji = 22
+            Case "UZDAT WODY" : id_klasyfikacji = 23
+            Case "WODOCIĄGI" : id_klasyfikacji = 24
         End Select
 
         pom_UE = ""
         If KRAJ_ZAGR = "U" Or KRAJ_ZAGR = "E" Then pom_UE = " , KontrahentUE=1 "
-        Tab_Wyk_Pol_Mes("Update kontrahent  set  TERMIN_NALEZNOSCI= " & _termin & ", ID_HANDLOWCA= " & id_user & " , KOD_KONTRAHENTA='" & _Index & "',  ID_KLASYFIKACJI= " & ile & " " & pom_UE & "  where ID_KONTRAHENTA=" & _MaxID, _MaxID, "0")
+        Tab_Wyk_Pol_Mes("Update kontrahent  set  TERMIN_NALEZNOSCI= " & _termin & ", ID_HANDLOWCA= " & id_handlowca & " , KOD_KONTRAHENTA='" & _Index & "',  ID_KLASYFIKACJI= " & id_klasyfikacji & " " & pom_UE & "  where ID_KONTRAHENTA=" & _MaxID, _MaxID, "0")
 
     End Sub
     Private Sub limit_kupiecki(_maxID As Integer, KREDYT As Double)
@@ -590,7 +590,7 @@ Public Class Form1
             Dim czy_jest_PW As Boolean = False
             Dim id_powst_dokumentu As Integer
             Dim id_kontrahenta As Integer = oddaj_Kontrahenta("", "", False)
-            Dim DATA_MSS As Double = CDate("1996-01-01").ToOADate + 36135 + 4 + 24
+            Dim DATA_MSS As Double = CDate("1996-01-01").ToOADate + 36163
 
             Dim zmiana As Boolean = True
             Dim suma_netto As Double = 0
@@ -624,7 +624,7 @@ Public Class Form1
                 For Each DataRow_ITEM_3 As DataRow In DT_STAN_TOWARU.Rows
                     TSL_Status.Text = "Generowanie PW (" & lp & " z " & ile & ") "
                     TS_Lewy.Refresh()
-                    Dim IDe_ARTYKULU As Object = DataRow_ITEM_3("ID_ARTYKULU")
+                    Dim ID_ARTYKULU As Object = DataRow_ITEM_3("ID_ARTYKULU")
                     Dim ILOSC As String = "0.01"
                     Dim vat_ = 0
                     Try
@@ -638,8 +638,8 @@ Public Class Form1
                     suma_VAT += Replace(CENA_DETAL, ".", ",") * Replace(CENA_NABYCIA, ".", ",")
                     Call dodaj_pozycje_do_pom_tab_VAT(ArrL_VAT, Replace(ILOSC, ".", ",") * CENA_NABYCIA, vat_)
                     pom_komendy = "Declare  @r_id_poz_dok numeric, @skrot_jedn varchar(5), @przelicznik int, @KodVatZakupu varchar(5), @CenaNettoZakupu decimal(16,2), @CenaBruttoZakupu decimal(16,2), @wartosc_pozycji_netto decimal(14,2), @wartosc_pozycji_brutto decimal(14,2), @err_cichy varchar(255), @ret tinyint" & Chr(13) & Chr(10)
-                    pom_komendy &= "select @skrot_jedn = j.skrot from ARTYKUL a inner join jednostka j on a.id_jednostki = j.id_jednostki inner join pozycja_zamowienia pz on pz.id_artykulu = a.id_artykulu where a.id_artykulu = " & IDe_ARTYKULU & Chr(13) & Chr(10)
-                    pom_komendy &= "exec  JL_ZatwierdzPozycje_Server " & id_powst_dokumentu & ", null, " & IDe_ARTYKULU & ", 'P', 'T', 'szt.', 1, " & CENA_NABYCIA & ", '" & vat_ & "', " & ILOSC & ", " & CENA_DETAL & ", 0, 0, 0, 2, 0, 2, 'FIFO', 1, " & DATA_MSS & ", 'Z', 0, 0, '', '', 0, 0, 0, @wartosc_pozycji_netto OUTPUT, @wartosc_pozycji_brutto OUTPUT, @r_id_poz_dok OUTPUT, 0, @err_cichy OUTPUT, 'k',0" & Chr(13) & Chr(10)
+                    pom_komendy &= "select @skrot_jedn = j.skrot from ARTYKUL a inner join jednostka j on a.id_jednostki = j.id_jednostki inner join pozycja_zamowienia pz on pz.id_artykulu = a.id_artykulu where a.id_artykulu = " & ID_ARTYKULU & Chr(13) & Chr(10)
+                    pom_komendy &= "exec  JL_ZatwierdzPozycje_Server " & id_powst_dokumentu & ", null, " & ID_ARTYKULU & ", 'P', 'T', 'szt.', 1, " & CENA_NABYCIA & ", '" & vat_ & "', " & ILOSC & ", " & CENA_DETAL & ", 0, 0, 0, 2, 0, 2, 'FIFO', 1, " & DATA_MSS & ", 'Z', 0, 0, '', '', 0, 0, 0, @wartosc_pozycji_netto OUTPUT, @wartosc_pozycji_brutto OUTPUT, @r_id_poz_dok OUTPUT, 0, @err_cichy OUTPUT, 'k',0" & Chr(13) & Chr(10)
                     pom_komendy &= "Update POZYCJA_DOKUMENTU_MAGAZYNOWEGO set ID_POZ_ORYGINALNEJ = @r_id_poz_dok, ID_OST_KOREKTY = @r_id_poz_dok, ID_POZ_KORYGOWANEJ = @r_id_poz_dok, ID_POW_KOREKTY = @r_id_poz_dok, FLAGA_STANU = 0 from pozycja_dokumentu_magazynowego p where p.id_poz_dok_mag = @r_id_poz_dok" & Chr(13) & Chr(10)
                     Tab_Wyk_Pol_Mes(pom_komendy, 0, 0)
                     System.Windows.Forms.Application.DoEvents()
@@ -704,7 +704,7 @@ Public Class Form1
         Dim id_typu As Integer = Tabela_Select("id_typu", "typ_dokumentu_magazynowego", "sygnatura = 'PW' and ID_FIRMY = " & pom_idfirmy, "", False).Rows(0)("id_typu")
 
         Dim id_kontrahenta As Integer = oddaj_Kontrahenta("", "", False)
-        Dim DATA_MSS As Double = CDate("1996-01-01").ToOADate + 36135 + 4 + 24
+        Dim DATA_MSS As Double = CDate("1996-01-01").ToOADate + 36163
         Dim zmiana As Boolean = True
         Dim suma_netto As Double = 0
         Dim suma_VAT As Double = 0
@@ -743,7 +743,7 @@ Public Class Form1
                     For Each DataRow_ITEM_4 As DataRow In DT_STAN_TOWARU.Rows
                         TSL_Status.Text = "Generowanie PW (" & lp & " z " & ile & ") "
                         TS_Lewy.Refresh()
-                        Dim IDe_ARTYKULU As Object = DataRow_ITEM_4("ID_ARTYKULU")
+                        Dim ID_ARTYKULU As Object = DataRow_ITEM_4("ID_ARTYKULU")
                         Dim ILOSC As String = CDbl(Replace(DataRow_ITEM_2(2), ".", ",")).ToString(System.Globalization.CultureInfo.InvariantCulture)
                         Dim vat_ = 0
                         Try
@@ -756,8 +756,8 @@ Public Class Form1
                         suma_netto += Replace(ILOSC, ".", ",") * Replace(CENA_NABYCIA, ".", ",")
                         suma_VAT += Replace(CENA_DETAL, ".", ",") * Replace(CENA_NABYCIA, ".", ",")
                         pom_komendy = "Declare  @r_id_poz_dok numeric, @skrot_jedn varchar(5), @przelicznik int, @KodVatZakupu varchar(5), @CenaNettoZakupu decimal(16,2), @CenaBruttoZakupu decimal(16,2), @wartosc_pozycji_netto decimal(14,2), @wartosc_pozycji_brutto decimal(14,2), @err_cichy varchar(255), @ret tinyint" & Chr(13) & Chr(10)
-                        pom_komendy &= "select @skrot_jedn = j.skrot from ARTYKUL a inner join jednostka j on a.id_jednostki = j.id_jednostki inner join pozycja_zamowienia pz on pz.id_artykulu = a.id_artykulu where a.id_artykulu = " & IDe_ARTYKULU & Chr(13) & Chr(10)
-                        pom_komendy &= "exec  JL_ZatwierdzPozycje_Server " & id_powst_dokumentu & ", null, " & IDe_ARTYKULU & ", 'P', 'T', 'szt.', 1, " & CENA_NABYCIA & ", '" & vat_ & "', " & ILOSC & ", " & CENA_DETAL & ", 0, 0, 0, 2, 0, 2, 'FIFO', 1, " & DATA_MSS & ", 'Z', 0, 0, '', '', 0, 0, 0, @wartosc_pozycji_netto OUTPUT, @wartosc_pozycji_brutto OUTPUT, @r_id_poz_dok OUTPUT, 0, @err_cichy OUTPUT, 'k',0" & Chr(13) & Chr(10)
+                        pom_komendy &= "select @skrot_jedn = j.skrot from ARTYKUL a inner join jednostka j on a.id_jednostki = j.id_jednostki inner join pozycja_zamowienia pz on pz.id_artykulu = a.id_artykulu where a.id_artykulu = " & ID_ARTYKULU & Chr(13) & Chr(10)
+                        pom_komendy &= "exec  JL_ZatwierdzPozycje_Server " & id_powst_dokumentu & ", null, " & ID_ARTYKULU & ", 'P', 'T', 'szt.', 1, " & CENA_NABYCIA & ", '" & vat_ & "', " & ILOSC & ", " & CENA_DETAL & ", 0, 0, 0, 2, 0, 2, 'FIFO', 1, " & DATA_MSS & ", 'Z', 0, 0, '', '', 0, 0, 0, @wartosc_pozycji_netto OUTPUT, @wartosc_pozycji_brutto OUTPUT, @r_id_poz_dok OUTPUT, 0, @err_cichy OUTPUT, 'k',0" & Chr(13) & Chr(10)
                         pom_komendy &= "Update POZYCJA_DOKUMENTU_MAGAZYNOWEGO set ID_POZ_ORYGINALNEJ = @r_id_poz_dok, ID_OST_KOREKTY = @r_id_poz_dok, ID_POZ_KORYGOWANEJ = @r_id_poz_dok, ID_POW_KOREKTY = @r_id_poz_dok, FLAGA_STANU = 0 from pozycja_dokumentu_magazynowego p where p.id_poz_dok_mag = @r_id_poz_dok" & Chr(13) & Chr(10)
                         Tab_Wyk_Pol_Mes(pom_komendy, 0, 0)
                         System.Windows.Forms.Application.DoEvents()
