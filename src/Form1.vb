@@ -710,8 +710,8 @@ Public Class Form1
         Dim suma_VAT As Double = 0
         Dim czy_jest_PW As Boolean = False
         Dim id_powst_dokumentu As Integer
-        For Each DataRow_ITEM_2 In a_Lines
-            Dim DT_Artykuly As DataTable = Tabela_Select("ID_ARTYKULU", "ARTYKUL", "INDEKS_KATALOGOWY='" & Replace(DataRow_ITEM_2(0), "'", "''") & "'", "", False)
+        For Each Pola_Wiersza In a_Lines
+            Dim DT_Artykuly As DataTable = Tabela_Select("ID_ARTYKULU", "ARTYKUL", "INDEKS_KATALOGOWY='" & Replace(Pola_Wiersza(0), "'", "''") & "'", "", False)
             If DT_Artykuly.Rows.Count > 0 Then
                 lp += 1
 
@@ -744,15 +744,15 @@ Public Class Form1
                         TSL_Status.Text = "Generowanie PW (" & lp & " z " & ile & ") "
                         TS_Lewy.Refresh()
                         Dim ID_ARTYKULU As Object = DataRow_ITEM_4("ID_ARTYKULU")
-                        Dim ILOSC As String = CDbl(Replace(DataRow_ITEM_2(2), ".", ",")).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                        Dim ILOSC As String = CDbl(Replace(Pola_Wiersza(2), ".", ",")).ToString(System.Globalization.CultureInfo.InvariantCulture)
                         Dim vat_ = 0
                         Try
                             vat_ = DataRow_ITEM_4("VAT_ZAKUPU")
                         Catch ex As Exception
                             vat_ = 0
                         End Try
-                        Dim CENA_DETAL As String = Replace(Replace(DataRow_ITEM_2(2), ".", ",") * (1 + (vat_ / 100)), ",", ".")
-                        Dim CENA_NABYCIA As String = CDbl(Replace(DataRow_ITEM_2(1), ".", ",")).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                        Dim CENA_DETAL As String = Replace(Replace(Pola_Wiersza(2), ".", ",") * (1 + (vat_ / 100)), ",", ".")
+                        Dim CENA_NABYCIA As String = CDbl(Replace(Pola_Wiersza(1), ".", ",")).ToString(System.Globalization.CultureInfo.InvariantCulture)
                         suma_netto += Replace(ILOSC, ".", ",") * Replace(CENA_NABYCIA, ".", ",")
                         suma_VAT += Replace(CENA_DETAL, ".", ",") * Replace(CENA_NABYCIA, ".", ",")
                         pom_komendy = "Declare  @r_id_poz_dok numeric, @skrot_jedn varchar(5), @przelicznik int, @KodVatZakupu varchar(5), @CenaNettoZakupu decimal(16,2), @CenaBruttoZakupu decimal(16,2), @wartosc_pozycji_netto decimal(14,2), @wartosc_pozycji_brutto decimal(14,2), @err_cichy varchar(255), @ret tinyint" & Chr(13) & Chr(10)
